@@ -1,0 +1,83 @@
+Option Compare Text
+
+Option Strict On
+Option Explicit On
+
+
+Namespace My.Resources
+    
+    <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Resources.Tools.StronglyTypedResourceBuilder", "4.0.0.0"), _
+     Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+     Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute(), _
+     Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
+    Friend Module Resources
+
+        Private resourceMan As Global.System.Resources.ResourceManager
+
+        Private resourceCulture As Global.System.Globalization.CultureInfo
+
+        '<summary>
+        '  Returns the cached ResourceManager instance used by this class.
+        '</summary>
+        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
+        Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+            Get
+                If Object.ReferenceEquals(resourceMan, Nothing) Then
+                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("CrossoverLib.Resources", GetType(Resources).Assembly)
+                    resourceMan = temp
+                End If
+                Return resourceMan
+            End Get
+        End Property
+
+        '<summary>
+        '  Overrides the current thread's CurrentUICulture property for all
+        '  resource lookups using this strongly typed resource class.
+        '</summary>
+        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
+        Friend Property Culture() As Global.System.Globalization.CultureInfo
+            Get
+                Return resourceCulture
+            End Get
+            Set(ByVal value As Global.System.Globalization.CultureInfo)
+                resourceCulture = value
+            End Set
+        End Property
+
+        Friend ReadOnly Property DestCatalogDefaultFileName() As String
+            Get
+                Return ResourceManager.GetString("DestCatalogDefaultFileName", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property ResourceCatalogCurrentVersion() As String
+            Get
+                Return ResourceManager.GetString("ResourceCatalogCurrentVersion", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property ResourceCatalogDefaultFileName() As String
+            Get
+                Return ResourceManager.GetString("ResourceCatalogDefaultFileName", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property SourceCatalogCurrentVersion() As String
+            Get
+                Return ResourceManager.GetString("SourceCatalogCurrentVersion", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property SourceCatalogDefaultFileName() As String
+            Get
+                Return ResourceManager.GetString("SourceCatalogDefaultFileName", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property SupportedCompressionTypes() As String
+            Get
+                Return ResourceManager.GetString("SupportedCompressionTypes", resourceCulture)
+            End Get
+        End Property
+    End Module
+End Namespace
