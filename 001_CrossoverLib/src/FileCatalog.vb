@@ -99,10 +99,10 @@ End Function
 
 End Function
 
-Private Records As New Dictionary(Of String, FileRecord)(StringComparer.InvariantCultureIgnoreCase) 'hashtable (full path and file name, file record)
-Private Folders As New Dictionary(Of String, Long)(StringComparer.InvariantCultureIgnoreCase) 'hash table used to record the full path of folders
-Private ExceptionFolders As New Dictionary(Of String, String)(StringComparer.InvariantCultureIgnoreCase) 'folders that shouldn't have files removed or the user warned about mirroring or detail records / messeages
-Private ExceptionFoldersWC As New SortedList(Of String, String)(StringComparer.InvariantCultureIgnoreCase) 'Wiledcard paths that will prevent user warnings or deleting extra files when syncing destination
+Private Records As New Dictionary(Of String, FileRecord)(New PathKeyComparer) 'hashtable (full path and file name, file record)
+Private Folders As New Dictionary(Of String, Long)(New PathKeyComparer) 'hash table used to record the full path of folders
+Private ExceptionFolders As New Dictionary(Of String, String)(New PathKeyComparer) 'folders that shouldn't have files removed or the user warned about mirroring or detail records / messeages
+Private ExceptionFoldersWC As New SortedList(Of String, String)(New PathKeyComparer) 'Wiledcard paths that will prevent user warnings or deleting extra files when syncing destination
 
 Private ContainedUpdates As Dictionary(Of String, CompressionRecords) '(container file path, compression records)
 Private _CurContainerDestBasePath As String
@@ -151,15 +151,15 @@ Public Function Build(ByRef Resource As ResourceCatalog, ByRef MirrorExeptions A
 
         'create or clear data members
         If Records Is Nothing Then
-            Records = New Dictionary(Of String, FileRecord)(StringComparer.InvariantCultureIgnoreCase)
+            Records = New Dictionary(Of String, FileRecord)(New PathKeyComparer)
         Else : Records.Clear()
         End If
         If Folders Is Nothing Then
-            Folders = New Dictionary(Of String, Long)(StringComparer.InvariantCultureIgnoreCase)
+            Folders = New Dictionary(Of String, Long)(New PathKeyComparer)
         Else : Folders.Clear()
         End If
         If ContainedUpdates Is Nothing Then
-            ContainedUpdates = New Dictionary(Of String, CompressionRecords)(StringComparer.InvariantCultureIgnoreCase)
+            ContainedUpdates = New Dictionary(Of String, CompressionRecords)(New PathKeyComparer)
         Else : ContainedUpdates.Clear()
         End If
 
@@ -232,7 +232,7 @@ Public Function Build(ByRef Resource As ResourceCatalog, ByRef MirrorExeptions A
                             Continue For
                         Else
                             ZipStream = New StringWriter
-                            ZipEx = ZipFile.Read(.SourceFullPath, ZipStream)
+                            ZipEx = ZipFile.Read(.SourceFullPath, New ReadOptions With {.StatusMessageWriter = ZipStream})
                             Using ZipEx
                                 'extract the files
                                 For Each ZipContainerEntry As ZipEntry In ZipEx
@@ -279,6 +279,7 @@ Public Function Build(ByRef Resource As ResourceCatalog, ByRef MirrorExeptions A
                                     Else
                                         UncompressedFilePath = System.IO.Path.GetFileName("c:\" & rec7z.FileName)
                                         FolderPath = System.IO.Path.GetDirectoryName(rec7z.FileName).Replace("/", "\") & "\"
+                                        If FolderPath = "\" Then FolderPath = ""
                                         FileDateUTC = rec7z.LastWriteTime.ToUniversalTime
                                     End If
                                     If Not IsWithinFolder(_CurContainerDestBasePath, _CurContainerDestBasePath & FolderPath & UncompressedFilePath) Then
@@ -425,7 +426,7 @@ Public Function CompareToDestination(ByVal UpdateDestination As Boolean, ByRef R
                     Else
                         'this folder is not in the default exception list, perform a wildcard on the first subfolder name in each supplied wildcard exception - (a) to see if the current folder is a wildcard exception if it hasn't been seen before and (b) to generate the message that warns the user that they have specified a mirror exception or that the system has inferred an exception
                         For Each Key As String In Me.ExceptionFoldersWC.Keys
-                            If cfDir.FullName.StartsWith(Key, StringComparison.InvariantCultureIgnoreCase) Then
+                            If cfDir.FullName.Replace("/", "\").StartsWith(Key.Replace("/", "\"), StringComparison.InvariantCultureIgnoreCase) Then
                                 WildCardException = True
                                 'add the wildcard match to the exception folders
                                 ExceptionFolders.Add(cfDir.FullName, "")
@@ -457,6 +458,7 @@ Public Function CompareToDestination(ByVal UpdateDestination As Boolean, ByRef R
                             'determine what the status should be based on reality rather than FileRecord's internal status, then add it to the comparison results
                             DestFileStatus = cf.CompareToDestination(CType(fedFileObject, System.IO.FileInfo))
                             If CompResults Then Results.Add(DestFileStatus, cf.DestFullPath, cf.FileInfo) 'add the item (by reference) to the destination comparison results
+                            If UpdateDestination AndAlso DestFileStatus = FileStatusType.Extra Then DeleteFile(fedFileObject.FullName, Results) 'a delete directive removes the file
                         End If
                     End If
                 Next
@@ -643,7 +645,7 @@ Private Function ExtractZipFiles(ByVal ContainerPath As String) As String
 
         'create the zip reader file
         'if the file does not exist, or it is not a zip file, or if an error occurs while initializing the file for extraction, a system exception will be thrown - the function should catch these all at once and return an error string
-        ZipEx = ZipFile.Read(ContainerPath, ZipStream)
+        ZipEx = ZipFile.Read(ContainerPath, New ReadOptions With {.StatusMessageWriter = ZipStream})
 
         ZipEx.ExtractExistingFile = ExtractExistingFileAction.OverwriteSilently
 
@@ -683,17 +685,17 @@ Private Sub InitializeExceptions(ByVal MirrorExceptions As List(Of String))
     Dim Wildcard As String = ""
 
     If ExceptionFolders Is Nothing Then
-        ExceptionFolders = New Dictionary(Of String, String)(StringComparer.InvariantCultureIgnoreCase)
+        ExceptionFolders = New Dictionary(Of String, String)(New PathKeyComparer)
     Else : ExceptionFolders.Clear()
     End If
     If ExceptionFoldersWC Is Nothing Then
-        ExceptionFoldersWC = New SortedList(Of String, String)(StringComparer.InvariantCultureIgnoreCase)
+        ExceptionFoldersWC = New SortedList(Of String, String)(New PathKeyComparer)
     Else : ExceptionFoldersWC.Clear()
     End If
 
     'always add some exceptions (these are hard-coded "sort of" system changes that are set by the rom-buidler build process) to the comma separated string list for mirroring exceptions
     ExceptionFolders.Add("c:\", "")
-    ExceptionFoldersWC.Add(Path.GetDirectoryName(Environment.SystemDirectory), "")
+    If Environment.SystemDirectory <> "" Then ExceptionFoldersWC.Add(Path.GetDirectoryName(Environment.SystemDirectory), "")
 
     'add any user specified exceptions to the comma separated string list for mirroring exceptions
     If MirrorExceptions IsNot Nothing Then
@@ -924,9 +926,9 @@ End Function
 Private Shared Function IsWithinFolder(ByVal BasePath As String, ByVal CandidatePath As String) As Boolean
     Try
         Dim FullBase As String = System.IO.Path.GetFullPath(BasePath)
-        If Not FullBase.EndsWith("\") Then FullBase &= "\"
+        If Not FullBase.EndsWith(System.IO.Path.DirectorySeparatorChar) Then FullBase &= System.IO.Path.DirectorySeparatorChar
         Dim FullCandidate As String = System.IO.Path.GetFullPath(CandidatePath)
-        If Not FullCandidate.EndsWith("\") Then FullCandidate &= "\"
+        If Not FullCandidate.EndsWith(System.IO.Path.DirectorySeparatorChar) Then FullCandidate &= System.IO.Path.DirectorySeparatorChar
         Return FullCandidate.StartsWith(FullBase, StringComparison.OrdinalIgnoreCase)
     Catch ex As Exception
         Return False

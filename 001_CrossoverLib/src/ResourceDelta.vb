@@ -159,6 +159,7 @@ Public Class ResourceDelta
             End If
             'step 1: look for a catalog
             ReturnValue = FileCatalog.Open(CatalogType.Source, SourceCatalog, _SrcCatalogFullPath, MirrorExceptions)
+            SourceCatalog.IgnoreInvalidCompressedFiles = _IgnoreInvalidCABs
             ' The source catalog is kept only when it opened with neither warning nor failure and
             ' has the current version. Anything else leads to a rebuild from the resource catalog.
             MessageStatus = Mid(ReturnValue, 1, 4)
@@ -175,6 +176,7 @@ Public Class ResourceDelta
             End If
             'the version is incompatible or there is a warning; create a compatible version
             SourceCatalog = New FileCatalog
+            SourceCatalog.IgnoreInvalidCompressedFiles = _IgnoreInvalidCABs
             ' Build adds its notes to Messages. They are copied to Results and cleared so later
             ' notes are not reported twice.
             ReturnValue = SourceCatalog.Build(ResourceCatalog, MirrorExceptions, Messages)
@@ -252,10 +254,10 @@ MoveToPass:
         If System.IO.File.Exists(Windows.Forms.Application.StartupPath + "\7z.dll") Then
             My.Settings.SevenZipSupportedLocally = True
             My.Settings.SevenZipLibraryPath = Windows.Forms.Application.StartupPath + "\7z.dll"
-        ElseIf System.IO.File.Exists(My.Settings.SevenZipPowerArchiverDefaultPath) Then
-            'or is there a user-supplied path to the 7-Zip DLL?
+        ElseIf System.IO.File.Exists(My.Settings.SevenZipStandardDefaultPath) Then
+            'or is 7-Zip installed at its standard path?
             My.Settings.SevenZipSupportedLocally = True
-            My.Settings.SevenZipLibraryPath = My.Settings.SevenZipPowerArchiverDefaultPath
+            My.Settings.SevenZipLibraryPath = My.Settings.SevenZipStandardDefaultPath
         ElseIf System.IO.File.Exists(My.Settings.SevenZipPowerArchiverDefaultPath) Then
             'or is there a user-supplied path to PowerArchiver installed on Program Files (x86)?
             My.Settings.SevenZipSupportedLocally = True
