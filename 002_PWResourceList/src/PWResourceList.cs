@@ -783,7 +783,7 @@ namespace PWResourceList
                             try
                             {
                                 Process RexampleProcess = new Process();
-                                RexampleProcess.StartInfo.FileName = sExecute;
+                                RexampleProcess.StartInfo.FileName = Path.GetFullPath(sExecute);
 
                                 RexampleProcess.StartInfo.UseShellExecute = false;
                                 RexampleProcess.StartInfo.RedirectStandardOutput = true;
@@ -924,8 +924,9 @@ namespace PWResourceList
 
                         Process RexampleProcess = new Process();
 
-                        RexampleProcess.StartInfo.FileName = sProgPath;
-                        RexampleProcess.StartInfo.Arguments = sRegManConsoleParameters;
+                        RexampleProcess.StartInfo.FileName = Path.GetFullPath(sProgPath);
+                        // Mono splits the arguments as a shell does, where "\" escapes the next character
+                        RexampleProcess.StartInfo.Arguments = Path.DirectorySeparatorChar == '/' ? sRegManConsoleParameters.Replace("\\", "\\\\") : sRegManConsoleParameters;
 
                         RexampleProcess.StartInfo.UseShellExecute = false;
                         RexampleProcess.StartInfo.RedirectStandardOutput = true;
