@@ -21,6 +21,7 @@ namespace PWResourceList
         private readonly ComboBox comboMode = new ComboBox { Location = new Point(216, 284), Width = 120, DropDownStyle = ComboBoxStyle.DropDownList };
         private readonly Button buttonApply = new Button { Text = "Apply", Location = new Point(348, 283), Width = 100 };
         private readonly Button buttonRemove = new Button { Text = "Remove", Location = new Point(460, 283), Width = 100 };
+        private readonly Button buttonClose = new Button { Text = "Close", Location = new Point(460, 312), Width = 100 };
         private readonly Timer timerReload = new Timer { Interval = 500 };
 
         public PWResourceEditor(string sXMLFile, int iProjectNo, int iDocumentNo)
@@ -29,17 +30,19 @@ namespace PWResourceList
             this.iProjectNo = iProjectNo;
             this.iDocumentNo = iDocumentNo;
             Text = "ResourceList Editor - " + Path.GetFileName(sXMLFile);
-            ClientSize = new Size(584, 320);
+            ClientSize = new Size(584, 348);
             listEntries.Columns.Add("Order", 60);
             listEntries.Columns.Add("File name", 260);
             listEntries.Columns.Add("Type", 110);
             listEntries.Columns.Add("Mode", 110);
             comboType.Items.AddRange(new object[] { "Other", "CAB", "RegmanXML", "CopyOut", "Execute" });
             comboMode.Items.AddRange(new object[] { "Relative", "Absolute", "FirstTime", "EveryTime" });
-            Controls.AddRange(new Control[] { listEntries, numOrder, comboType, comboMode, buttonApply, buttonRemove });
+            Controls.AddRange(new Control[] { listEntries, numOrder, comboType, comboMode, buttonApply, buttonRemove, buttonClose });
+            CancelButton = buttonClose;
             listEntries.SelectedIndexChanged += (sender, e) => ShowSelected();
             buttonApply.Click += (sender, e) => ApplySelected();
             buttonRemove.Click += (sender, e) => RemoveSelected();
+            buttonClose.Click += (sender, e) => Close();
             timerReload.Tick += (sender, e) => { if (File.GetLastWriteTimeUtc(sFile) != loadedTime) LoadList(); };
             FormClosed += (sender, e) => CloseList();
             LoadList();

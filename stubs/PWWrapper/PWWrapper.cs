@@ -164,7 +164,8 @@ public static class PWWrapper
         if (copy == null || !File.Exists(copy)) return false;
         var stored = new FileInfo(Stored(document));
         var local = new FileInfo(copy);
-        return stored.Length == local.Length && stored.LastWriteTimeUtc == local.LastWriteTimeUtc;
+        // Setting a file's time here keeps microseconds only, so times within a second are the same.
+        return stored.Length == local.Length && Math.Abs((stored.LastWriteTimeUtc - local.LastWriteTimeUtc).TotalSeconds) < 1;
     }
 
     public static bool aaApi_PurgeDocumentCopy(int projectId, int documentId, int userId)
