@@ -186,7 +186,7 @@ Public Function Build(ByRef Resource As ResourceCatalog, ByRef MirrorExeptions A
             End If
 
             For Each ConType As String In InstallConstants
-                If pRec.FileName.EndsWith("." & ConType) Then
+                If pRec.FileName.EndsWith("." & ConType, StringComparison.OrdinalIgnoreCase) Then
                     CompReturn = True
                     Exit For
                 End If
@@ -470,6 +470,7 @@ Public Function CompareToDestination(ByVal UpdateDestination As Boolean, ByRef R
         For Each kvp As KeyValuePair(Of String, FileRecord) In Records 'iterater through each file in the Source
             CurrentStep = "Records"
             cr = kvp.Value
+            If cr.IsDeleteDirective Then Continue For 'a delete directive is never copied
             'compare the Dest to Source if the file has not yet been evalued (determined to be missing, new, changed (if contained then the container contents will be compared), etc.)
             If cr.Status = FileStatusType.Initialized Then
                 'want a list of destination missing files if ever the file is missing

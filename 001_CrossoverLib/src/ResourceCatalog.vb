@@ -290,10 +290,10 @@ Public Class FileRecord
 
         If InStr(Me._fi.Name, "!~", CompareMethod.Text) > 0 Then
             If InStr(Me._fi.Name, "!~Delete", CompareMethod.Text) > 0 Then
-                Me._fi.Name = Trim(Me._fi.Name.Replace("!~Delete", ""))
+                Me._fi.Name = Trim(Replace(Me._fi.Name, "!~Delete", "", Compare:=CompareMethod.Text))
                 blnIsDeleteDirective = True
             ElseIf InStr(Me._fi.Name, "!~Del", CompareMethod.Text) > 0 Then
-                Me._fi.Name = Trim(Me._fi.Name.Replace("!~Del", ""))
+                Me._fi.Name = Trim(Replace(Me._fi.Name, "!~Del", "", Compare:=CompareMethod.Text))
                 blnIsDeleteDirective = True
             End If
         End If
@@ -597,7 +597,7 @@ Public Class ResourceCatalog
                 'Whether or not a file is extractible is determined by the file type.
                 IsZip = False
                 For Each suffix In supportedTypes
-                    If StaticFileName.EndsWith("." & suffix) Then
+                    If StaticFileName.EndsWith("." & suffix, StringComparison.OrdinalIgnoreCase) Then
                         IsZip = True
                         Exit For
                     End If

@@ -212,6 +212,8 @@ ValidateSource:
                 '3. The information in the file is invalid in some unexpected way
                 'generate a new source
                 ReturnValue = SourceCatalog.Build(ResourceCatalog, MirrorExceptions, Messages)
+                Results.AppendMessages(Messages)
+                Messages.Clear()
                 ' Only Build's result is kept in ReturnValue, and it decides at MoveToPass whether
                 ' the run continues.
                 SourceCatalog.SaveAs(_SrcCatalogFullPath)

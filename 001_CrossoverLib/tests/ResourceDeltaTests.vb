@@ -115,8 +115,9 @@ Public Class ResourceDeltaTests
     <Fact>
     Public Sub DeleteDirectivesRemoveTheFile()
         Source("a.txt", "alpha")
+        Source("old.txt", "old")
         AddDocument(1, "a.txt", "dest")
-        AddDocument(2, "old.txt!~Delete", "dest")
+        AddDocument(2, "old.txt!~delete", "dest")
         AddDocument(3, "older.txt!~Del", "dest")
         Directory.CreateDirectory(Root & "/dest")
         File.WriteAllText(Root & "/dest/old.txt", "old")
@@ -127,6 +128,13 @@ Public Class ResourceDeltaTests
         Assert.False(File.Exists(Root & "/dest/old.txt"))
         Assert.False(File.Exists(Root & "/dest/older.txt"))
         Assert.True(File.Exists(Root & "/dest/a.txt"))
+
+        ' A later run neither copies a deleted file back nor reports it.
+        Assert.Equal("Pass", Run())
+        Assert.Equal("dest\a.txt", Found("Same"))
+        Assert.Equal("", Found("Missing") & Found("Extra"))
+        Assert.DoesNotContain("Fail", Messages())
+        Assert.False(File.Exists(Root & "/dest/old.txt"))
     End Sub
 
     <Fact>
@@ -136,11 +144,11 @@ Public Class ResourceDeltaTests
         Using Zip As New Ionic.Zip.ZipFile
             Zip.AddFile(Root & "/src/top.txt", "")
             Zip.AddFile(Root & "/src/sub/inner.txt", "sub")
-            Zip.Save(Root & "/src/z.zip")
+            Zip.Save(Root & "/src/z.ZIP")
         End Using
         Tool("gcab", "-c c.cab top.txt sub/inner.txt")
         Tool("7z", "a -bd s.7z top.txt sub/inner.txt")
-        AddDocument(1, "z.zip", "z", "ExtractFiles=""true""")
+        AddDocument(1, "z.ZIP", "z", "ExtractFiles=""true""")
         AddDocument(2, "c.cab", "c")
         AddDocument(3, "s.7z", "s", "ExtractFiles=""true""")
         AddDocument(4, "top.txt", "copy", "ExtractFiles=""true""")
@@ -173,8 +181,11 @@ Public Class ResourceDeltaTests
             Zip.AddFile(Root & "/src/top.txt", "")
             Zip.Save(Root & "/src/z.zip")
         End Using
-        AddDocument(1, "z.zip", "dest", "ExtractFiles=""false""")
+        AddDocument(1, "top.txt", "plain")
+        Assert.Equal("Pass", Run())
 
+        ' The changed list rebuilds the saved source catalog, whose warnings are reported too.
+        AddDocument(2, "z.zip", "dest", "ExtractFiles=""false""")
         Assert.Equal("Pass", Run())
         Assert.Contains("'z.zip' is a container file but is not marked for extraction", Messages())
         Assert.True(File.Exists(Root & "/dest/z.zip"))
