@@ -310,6 +310,7 @@ Finished:
 
             'Read decrypted XML from temp location
             Try
+                dsData = New DataSet()
                 dsData.ReadXml(strTempFile)
                 dsDataTemp.Merge(dsData)
             Catch ex As Exception
@@ -1001,7 +1002,7 @@ Finished:
 
 
         Select Case strParentKey
-            Case Is = "HKCR"
+            Case Is = "HKCR", "HKEY_CLASSES_ROOT"
                 If strName = Nothing Then
                     Dim strKeys() As String = strChildKey.Split("\")
                     Dim strKeyName As String = Nothing
@@ -1013,7 +1014,7 @@ Finished:
                     End If
                     Try
                         'Open subkey
-                        objRegKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(strChildKey.Replace(strKeyName, ""), True)
+                        objRegKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(Left(strChildKey, InStrRev(strChildKey.TrimEnd("\"c), "\")), True)
                         If objRegKey Is Nothing Then
                             ' setting does not exist
                             Write2Log(EventLogEntryType.Information, "I-2-041", "RegManConsole-DeleteRegistryKey()", "Registry setting #" & intRecord & " does Not exist.", True)
@@ -1039,7 +1040,7 @@ Finished:
                     Catch ex As Exception
                     End Try
                 End If
-            Case Is = "HKCU"
+            Case Is = "HKCU", "HKEY_CURRENT_USER"
                 If strName = Nothing Then
                     Dim strKeys() As String = strChildKey.Split("\")
                     Dim strKeyName As String = Nothing
@@ -1051,7 +1052,7 @@ Finished:
                     End If
                     Try
                         'Open subkey
-                        objRegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(strChildKey.Replace(strKeyName, ""), True)
+                        objRegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(Left(strChildKey, InStrRev(strChildKey.TrimEnd("\"c), "\")), True)
                         If objRegKey Is Nothing Then
                             ' setting does not exist
                             Write2Log(EventLogEntryType.Information, "I-2-045", "RegManConsole-DeleteRegistryKey()", "Registry setting #" & intRecord & " does Not exist.", True)
@@ -1078,7 +1079,7 @@ Finished:
                     End Try
                 End If
 
-            Case Is = "HKLM"
+            Case Is = "HKLM", "HKEY_LOCAL_MACHINE"
                 If strName = Nothing Then
                     Dim strKeys() As String = strChildKey.Split("\")
                     Dim strKeyName As String = Nothing
@@ -1090,7 +1091,7 @@ Finished:
                     End If
                     Try
                         'Open subkey
-                        objRegKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(strChildKey.Replace(strKeyName, ""), True)
+                        objRegKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(Left(strChildKey, InStrRev(strChildKey.TrimEnd("\"c), "\")), True)
                         If objRegKey Is Nothing Then
                             ' setting does not exist
                             Write2Log(EventLogEntryType.Information, "I-2-049", "RegManConsole-DeleteRegistryKey()", "Registry setting #" & intRecord & " does Not exist.", True)
@@ -1117,7 +1118,7 @@ Finished:
                     End Try
                 End If
 
-            Case Is = "HKU"
+            Case Is = "HKU", "HKEY_USERS"
                 If strName = Nothing Then
                     Dim strKeys() As String = strChildKey.Split("\")
                     Dim strKeyName As String = Nothing
@@ -1129,7 +1130,7 @@ Finished:
                     End If
                     Try
                         'Open subkey
-                        objRegKey = Microsoft.Win32.Registry.Users.OpenSubKey(strChildKey.Replace(strKeyName, ""), True)
+                        objRegKey = Microsoft.Win32.Registry.Users.OpenSubKey(Left(strChildKey, InStrRev(strChildKey.TrimEnd("\"c), "\")), True)
                         If objRegKey Is Nothing Then
                             ' setting does not exist
                             Write2Log(EventLogEntryType.Information, "I-2-053", "RegManConsole-DeleteRegistryKey()", "Registry setting #" & intRecord & " does Not exist.", True)
@@ -1156,7 +1157,7 @@ Finished:
                     End Try
                 End If
 
-            Case Is = "HKCC"
+            Case Is = "HKCC", "HKEY_CURRENT_CONFIG"
                 If strName = Nothing Then
                     Dim strKeys() As String = strChildKey.Split("\")
                     Dim strKeyName As String = Nothing
@@ -1168,7 +1169,7 @@ Finished:
                     End If
                     Try
                         'Open subkey
-                        objRegKey = Microsoft.Win32.Registry.CurrentConfig.OpenSubKey(strChildKey.Replace(strKeyName, ""), True)
+                        objRegKey = Microsoft.Win32.Registry.CurrentConfig.OpenSubKey(Left(strChildKey, InStrRev(strChildKey.TrimEnd("\"c), "\")), True)
                         If objRegKey Is Nothing Then
                             ' setting does not exist
                             Write2Log(EventLogEntryType.Information, "I-2-057", "RegManConsole-DeleteRegistryKey()", "Registry setting #" & intRecord & " does Not exist.", True)

@@ -73,7 +73,10 @@ Public Class RegManConsoleTests
             "HKCU\Software\Test\Deep|Edited|old|REG_SZ|ADD;",
             "HKCU\Software\Test\Deep|Both|old|REG_SZ|ADD;",
             "HKCU\Software\Test\Deep|Gone|old|REG_SZ|ADD;",
-            "HKCU\Software\Test\Doomed|Any|x|REG_SZ|ADD;"))
+            "HKCU\Software\Test\Doomed|Any|x|REG_SZ|ADD;",
+            "HKCU\Software\Test\Tool|Kept|x|REG_SZ|ADD;",
+            "HKCU\Software\Test\Tool\Tool|Any|x|REG_SZ|ADD;",
+            "HKEY_CURRENT_USER\Software\Test\Long|Gone|x|REG_SZ|ADD;"))
         Assert.Equal("string:old", Value("CurrentUser", "Software\Test\Deep", "Kept"))
 
         Run("/debug=false/testing=false/mode=pw/file=" & Settings("regs.xml",
@@ -85,6 +88,8 @@ Public Class RegManConsoleTests
             "HKCU\Software\Test\Deep|Fresh|new|REG_SZ|ADD;EDIT;",
             "HKCU\Software\Test\Deep|Gone||REG_SZ|DELETE;",
             "HKCU\Software\Test\Doomed|||REG_SZ|DELETE;",
+            "HKCU\Software\Test\Tool\Tool|||REG_SZ|DELETE;",
+            "HKEY_CURRENT_USER\Software\Test\Long|Gone||REG_SZ|DELETE;",
             "HKCU\Software\Test\Deep|Skipped|new|REG_SZ|",
             "HKLM\Software\Test|Count|42|REG_DWORD|ADD;",
             "HKCR\Test\Classes|Path|%TEMP%|REG_EXPAND_SZ|ADD;",
@@ -98,6 +103,9 @@ Public Class RegManConsoleTests
         Assert.Equal("string:new", Value("CurrentUser", "Software\Test\Deep", "Fresh"))
         Assert.Null(Value("CurrentUser", "Software\Test\Deep", "Gone"))
         Assert.False(KeyExists("CurrentUser", "Software\Test\Doomed"))
+        Assert.False(KeyExists("CurrentUser", "Software\Test\Tool\Tool"))
+        Assert.Equal("string:x", Value("CurrentUser", "Software\Test\Tool", "Kept"))
+        Assert.Null(Value("CurrentUser", "Software\Test\Long", "Gone"))
         Assert.Null(Value("CurrentUser", "Software\Test\Deep", "Skipped"))
         Assert.Equal("int:42", Value("LocalMachine", "Software\Test", "Count"))
         Assert.Equal("expand:%TEMP%", Value("ClassesRoot", "Test\Classes", "Path"))
@@ -107,13 +115,16 @@ Public Class RegManConsoleTests
 
     <Fact>
     Public Sub ResourceListAppliesItsRegmanDocumentsInOrder()
-        Settings("first.xml", "HKCU\Software\Order|Last|first|REG_SZ|ADD;EDIT;", "HKCU\Software\Order|OnlyFirst|yes|REG_SZ|ADD;")
-        Settings("second.xml", "HKCU\Software\Order|Last|second|REG_SZ|ADD;EDIT;")
+        ' Each file's rows are applied once: first's EDIT; finds no value, second's ADD; makes it.
+        Settings("first.xml", "HKCU\Software\Order|Last|first|REG_SZ|EDIT;", "HKCU\Software\Order|OnlyFirst|yes|REG_SZ|ADD;")
+        Settings("second.xml", "HKCU\Software\Order|Last|second|REG_SZ|ADD;")
+        Settings("third.xml", "HKCU\Software\Order|Third|yes|REG_SZ|ADD;")
         Settings("other.xml", "HKCU\Software\Order|Other|yes|REG_SZ|ADD;")
         File.WriteAllText(Root & "/pw.resourcelist", String.Format(
             "<ResourceListDocuments>" &
             "<Document><Local FileSourceLocation=""{0}\"" FileName=""second.xml"" Order=""2"" Type=""RegmanXML""/></Document>" &
             "<Document><Local FileSourceLocation=""{0}\"" FileName=""other.xml"" Order=""3"" Type=""Other""/></Document>" &
+            "<Document><Local FileSourceLocation=""{0}\"" FileName=""third.xml"" Order=""4"" Type=""RegmanXML""/></Document>" &
             "<Document><Local FileSourceLocation=""{0}\"" FileName=""first.xml"" Order=""1"" Type=""RegmanXML""/></Document>" &
             "</ResourceListDocuments>", Win("")))
 
@@ -121,6 +132,7 @@ Public Class RegManConsoleTests
 
         Assert.Equal("string:second", Value("CurrentUser", "Software\Order", "Last"))
         Assert.Equal("string:yes", Value("CurrentUser", "Software\Order", "OnlyFirst"))
+        Assert.Equal("string:yes", Value("CurrentUser", "Software\Order", "Third"))
         Assert.Null(Value("CurrentUser", "Software\Order", "Other"))
     End Sub
 
