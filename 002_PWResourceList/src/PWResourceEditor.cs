@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using System.IO;
+using System.Linq;
 using System.Windows.Forms;
 using System.Xml;
 
@@ -9,6 +10,7 @@ namespace PWResourceList
     // The ResourceList editor: shows the list's Document entries, lets the user set Order, Type and
     // Mode or remove an entry (each change is saved at once), shows entries that other commands add
     // to the file while it is open, and on closing saves the list and checks the document back in.
+    // It keeps the Orders 1 to the number of entries, which CopyOutFilesFromXML visits.
     public class PWResourceEditor : Form
     {
         private readonly string sFile;
@@ -67,13 +69,14 @@ namespace PWResourceList
                 item.Tag = entry;
                 listEntries.Items.Add(item);
             }
+            numOrder.Maximum = Math.Max(listEntries.Items.Count, 1);
         }
 
         private void ShowSelected()
         {
             if (Selected == null) return;
             int order;
-            numOrder.Value = int.TryParse(Selected.GetAttribute("Order"), out order) ? Math.Max(order, 1) : 1;
+            numOrder.Value = Math.Min(int.TryParse(Selected.GetAttribute("Order"), out order) ? Math.Max(order, 1) : 1, numOrder.Maximum);
             comboType.SelectedItem = Selected.GetAttribute("Type");
             comboMode.SelectedItem = Selected.GetAttribute("Mode");
         }
@@ -81,7 +84,7 @@ namespace PWResourceList
         private void ApplySelected()
         {
             if (Selected == null) return;
-            Selected.SetAttribute("Order", numOrder.Value.ToString());
+            Renumber(Selected, (int)numOrder.Value);
             if (comboType.SelectedItem != null) Selected.SetAttribute("Type", comboType.SelectedItem.ToString());
             if (comboMode.SelectedItem != null) Selected.SetAttribute("Mode", comboMode.SelectedItem.ToString());
             SaveList();
@@ -91,7 +94,19 @@ namespace PWResourceList
         {
             if (Selected == null) return;
             Selected.ParentNode.RemoveChild(Selected);
+            Renumber(null, 0);
             SaveList();
+        }
+
+        // Numbers the entries 1 to N in the sequence of their Orders, with moved put at place order.
+        private void Renumber(XmlElement moved, int order)
+        {
+            int value;
+            var entries = xmlDoc.GetElementsByTagName("Document").Cast<XmlElement>().Where(entry => entry != moved)
+                .OrderBy(entry => int.TryParse(entry.GetAttribute("Order"), out value) ? value : 0).ToList();
+            if (moved != null) entries.Insert(order - 1, moved);
+            for (int i = 0; i < entries.Count; i++)
+                entries[i].SetAttribute("Order", (i + 1).ToString());
         }
 
         private void SaveList()

@@ -489,7 +489,7 @@ namespace PWResourceList
             bool boolRegManFile = false;
             bool executeTest = false;
             string sProjXlsFile = "";
-            frmStatus frmStatusBarCO;
+            frmStatus frmStatusBarCO = null;
 
             try
             {
@@ -971,6 +971,7 @@ namespace PWResourceList
             }
             catch (Exception excep)
             {
+                if (frmStatusBarCO != null) frmStatusBarCO.Close();
                 MessageBox.Show(excep.Message, "error", MessageBoxButtons.OK, MessageBoxIcon.Information);
             }
             return false;

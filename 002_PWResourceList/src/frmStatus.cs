@@ -19,6 +19,15 @@ namespace PWResourceList
             Controls.AddRange(new Control[] { labelFile, progressBar, labelStatus });
         }
 
+        // Under Mono, Form.Refresh() repaints the progress bar but not the labels, so they are
+        // repainted too.
+        public override void Refresh()
+        {
+            base.Refresh();
+            labelFile.Refresh();
+            labelStatus.Refresh();
+        }
+
         public int ProgressValue
         {
             get { return progressBar.Value; }

@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Security.Cryptography;
 using System.Text;
+using System.Threading;
 using System.Xml.Linq;
 using Xunit;
 
@@ -38,9 +39,10 @@ public class PWResourceListTests : IDisposable
             File.WriteAllBytes(session.Root + "/store/" + id + name, aes.CreateEncryptor(new byte[32], new byte[16]).TransformFinalBlock(plain, 0, plain.Length));
     }
 
+    // It runs for a second, so the progress form is up a while.
     void ExecuteDocument(int id)
     {
-        session.Document(id, "run.sh", "#!/bin/sh\necho ran >> \"$(dirname \"$0\")/../ran.log\"\n");
+        session.Document(id, "run.sh", "#!/bin/sh\nsleep 1\necho ran >> \"$(dirname \"$0\")/../ran.log\"\n");
         Run("chmod", "+x " + id + "run.sh", session.Root + "/store");
     }
 
@@ -65,8 +67,14 @@ public class PWResourceListTests : IDisposable
         session.Document(6, "survey.sdr", "sdr");
         session.Document(7, "10045.xls", "xls");
         session.ResourceList(1, "7|6|Other|", "2|1|Other|", "3|2|RegmanXML|", "4|3|CAB|", "5|4|Execute|EveryTime", "6|5|Other|");
+        int black = -1;
+        var looker = new Thread(() => black = Session.BlackPixels("ResourceList"));
+        looker.Start();
 
         Assert.Contains("CopyOutFilesFromXML: True", session.Host(None, "CopyOutFilesFromXML 2 1"));
+        looker.Join();
+        // The progress form shows its labels: unpainted, each is a black box of 360 by 20.
+        Assert.InRange(black, 0, 3600);
 
         var list = XDocument.Load(session.Work + "Project.resourcelist");
         Assert.Equal(new[] { "10045.xls", "notes.txt", "regs.xml", "pack.cab", "run.sh", "survey.sdr" },
@@ -147,6 +155,7 @@ public class PWResourceListTests : IDisposable
 
         Assert.Contains("PurgeFilesFromXML: False", session.Host(new[] { "Error|Return" }, "PurgeFilesFromXML 2 1"));
         Assert.Contains("DisplayAndEditResourceList: False", session.Host(new[] { "Error|Return" }, "DisplayAndEditResourceList 2 1"));
+        Assert.Contains("CopyOutFilesFromXML: False", session.Host(new[] { "error|Return" }, "CopyOutFilesFromXML 2 1"));
         Assert.DoesNotContain("CheckedOut", session.Datasource.ToString());
     }
 
@@ -182,9 +191,10 @@ public class PWResourceListTests : IDisposable
     public void ReadAttributesFromXMLWritesTheCustomAttributes()
     {
         session.Document(2, "notes.txt", "notes", resourceListType: "Relative");
-        session.Document(3, "attributes.xml", "<Document><Custom><CustomAttribute Name=\"ResourceListType\">Absolute</CustomAttribute></Custom></Document>", resourceListType: "Relative");
+        session.Document(2, "attributes.xml", "<Document><Custom><CustomAttribute Name=\"ResourceListType\">Absolute</CustomAttribute></Custom></Document>", project: 1, resourceListType: "Relative");
 
-        Assert.Contains("ReadAttributesFromXML: True", session.Host(None, "ReadAttributesFromXML 2 3"));
+        // Document 2 of project 1, not document 2 of project 2.
+        Assert.Contains("ReadAttributesFromXML: True", session.Host(None, "ReadAttributesFromXML 1 2"));
 
         Assert.Equal(new[] { "Relative", "Absolute" }, session.Datasource.Root.Elements("Document").Elements("Attribute").Select(a => a.Value));
     }
@@ -192,21 +202,31 @@ public class PWResourceListTests : IDisposable
     [Fact]
     public void EditorShowsEditsAndChecksInTheList()
     {
+        string pack = session.Root + "/pack";
+        Directory.CreateDirectory(pack);
+        File.WriteAllText(pack + "/top.txt", "top");
         session.Document(2, "notes.txt", "notes");
-        session.Document(3, "pack.cab", "cab");
-        session.ResourceList(1, "2|1|Other|");
+        session.Document(3, "a.txt", "a");
+        session.Document(4, "b.txt", "b");
+        session.Document(5, "pack.cab", "");
+        Run("gcab", "-c ../store/5pack.cab top.txt", pack);
+        session.ResourceList(1, "2|1|Other|", "3|2|Other|", "4|3|Other|");
 
-        string output = session.Host(new[] { "ResouceList Error|Return", "ResourceList Editor - Project.resourcelist|mousemove --window {0} 60 40 click 1 sleep 0.5 mousemove --window {0} 510 293 click 1 sleep 1 mousemove --window {0} 510 322 click 1" },
-            "DisplayAndEditResourceList 2 1", "WriteDocumentDetailsToXML 2 3", "DisplayAndEditResourceList 2 1");
+        // Removes notes.txt (row 1), then moves pack.cab (row 3 after that) one place up.
+        string output = session.Host(new[] { "ResouceList Error|Return", "ResourceList Editor - Project.resourcelist|mousemove --window {0} 60 40 click 1 sleep 0.5 mousemove --window {0} 510 293 click 1 sleep 1 " +
+            "mousemove --window {0} 60 73 click 1 sleep 0.5 mousemove --window {0} 61 298 click 1 sleep 0.5 mousemove --window {0} 398 294 click 1 sleep 1 mousemove --window {0} 510 322 click 1" },
+            "DisplayAndEditResourceList 2 1", "WriteDocumentDetailsToXML 2 5", "DisplayAndEditResourceList 2 1");
 
         Assert.Contains("DisplayAndEditResourceList: True", output);
         Assert.Contains("WriteDocumentDetailsToXML: True", output);
         Assert.Contains("DisplayAndEditResourceList: False", output);
-        XElement added = XDocument.Parse(session.Stored(1)).Root.Elements("Document").Single();
-        Assert.Equal("3", (string)added.Attribute("DocumentNumber"));
-        Assert.Equal("CAB", (string)added.Attribute("Type"));
-        Assert.Equal("2", (string)added.Attribute("Order"));
+        XElement[] entries = XDocument.Parse(session.Stored(1)).Root.Elements("Document").ToArray();
+        Assert.Equal(new[] { "3:1", "4:3", "5:2" }, entries.Select(d => (string)d.Attribute("DocumentNumber") + ":" + (string)d.Attribute("Order")));
+        Assert.Equal("CAB", (string)entries[2].Attribute("Type"));
         Assert.DoesNotContain("CheckedOut", session.Datasource.ToString());
+
+        Assert.Contains("CopyOutFilesFromXML: True", session.Host(None, "CopyOutFilesFromXML 2 1"));
+        Assert.Equal(new[] { "a.txt", "b.txt", "top.txt" }, Directory.GetFiles(session.Dest).Select(Path.GetFileName).OrderBy(name => name));
     }
 
     [Fact]

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Threading;
@@ -117,20 +118,47 @@ public sealed class Session : IDisposable
 
     static bool Answer(string title, string keys, Process host)
     {
-        for (int i = 0; i < 300 && !host.HasExited; i++)
+        string id = Window(title, () => host.HasExited);
+        if (id.Length == 0) return false;
+        Thread.Sleep(1000);
+        Xdotool("windowfocus --sync " + id);
+        Xdotool(keys.Contains("{0}") ? string.Format(keys, id) : "key --clearmodifiers " + keys);
+        Thread.Sleep(500);
+        return true;
+    }
+
+    // The id of the window titled title once it appears, or "" after 30 seconds or once ended().
+    static string Window(string title, Func<bool> ended)
+    {
+        for (int i = 0; i < 300 && !ended(); i++)
         {
             string id = Xdotool("search --name \"^" + title + "$\"").Split('\n')[0].Trim();
-            if (id.Length > 0)
-            {
-                Thread.Sleep(1000);
-                Xdotool("windowfocus --sync " + id);
-                Xdotool(keys.Contains("{0}") ? string.Format(keys, id) : "key --clearmodifiers " + keys);
-                Thread.Sleep(500);
-                return true;
-            }
+            if (id.Length > 0) return id;
             Thread.Sleep(100);
         }
-        return false;
+        return "";
+    }
+
+    // The black pixels on screen of the window titled title, soon after it appears (an unpainted
+    // control is black), or -1 when it does not appear or is gone by then.
+    public static int BlackPixels(string title)
+    {
+        string id = Window(title, () => false);
+        if (id.Length == 0) return -1;
+        Thread.Sleep(300);
+        Dictionary<string, int> geometry = Xdotool("getwindowgeometry --shell " + id).Split('\n').Where(line => line.Contains("="))
+            .ToDictionary(line => line.Split('=')[0], line => int.Parse(line.Split('=')[1]));
+        if (!geometry.ContainsKey("WIDTH")) return -1;
+        using (var shot = new Bitmap(geometry["WIDTH"], geometry["HEIGHT"]))
+        {
+            using (Graphics graphics = Graphics.FromImage(shot))
+                graphics.CopyFromScreen(geometry["X"], geometry["Y"], 0, 0, shot.Size);
+            int black = 0;
+            for (int x = 0; x < shot.Width; x++)
+                for (int y = 0; y < shot.Height; y++)
+                    if (shot.GetPixel(x, y).ToArgb() == Color.Black.ToArgb()) black++;
+            return black;
+        }
     }
 
     static string Xdotool(string arguments)

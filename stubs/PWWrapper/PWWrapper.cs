@@ -345,10 +345,10 @@ public static class PWWrapper
         return true;
     }
 
-    // Writes the pending column values to the row whose key column holds keyValue.
+    // Writes the pending column values to the row of the preceding selection whose key column holds keyValue.
     public static bool aaApi_UpdateLinkData(int tableId, int keyColumnId, string keyValue)
     {
-        XElement document = Documents().FirstOrDefault(d => (string)d.Attribute("Id") == keyValue);
+        XElement document = _linkRows.FirstOrDefault(d => (string)d.Attribute("Id") == keyValue);
         if (document == null || keyColumnId != KeyColumn) return Fail("No attribute record " + keyValue);
         foreach (var update in _pendingUpdates)
         {
