@@ -134,13 +134,13 @@ Public Class ResourceDelta
                 ElseIf LastResourceCatalog.CatalogVersion = My.Resources.ResourceCatalogCurrentVersion Then
                     'both are the same version - compare
                     ReturnValue = ResourceCatalog.CompareTo(LastResourceCatalog, True)
+                    ResourceCatalog.ResourceListPath = _ResourceListFolderPath + My.Resources.ResourceCatalogDefaultFileName
                     ' A failed comparison still saves the current catalog; only its error text is
                     ' reported, as a warning.
                     If ResourceCatalog.Status <> FileStatusType.Same Then
                         If ReturnValue <> "Pass" Then
                             Results.AddMessage("Warn: The persisted resource could not be compared due to error " + Mid(ReturnValue, 7))
                         End If
-                        ResourceCatalog.ResourceListPath = _ResourceListFolderPath + My.Resources.ResourceCatalogDefaultFileName
                         ResourceCatalog.SaveAs(_ResourceListFolderPath + My.Resources.ResourceCatalogDefaultFileName)
                     End If
                 Else

@@ -92,6 +92,17 @@ Public Class ResourceDeltaTests
         Assert.Equal("", Found("Missing") & Found("Extra") & Found("Different"))
         Assert.DoesNotContain("Warn", Messages())
 
+        ' A lost or damaged source catalog is rebuilt once and used again on the next run.
+        For Each Damage As String In {"", "damaged"}
+            File.Delete(Root & "/list/Source Catalog.xov")
+            If Damage <> "" Then File.WriteAllText(Root & "/list/Source Catalog.xov", Damage)
+            Run()
+            Assert.Contains("Completed Source Catalog Build", Messages())
+            Assert.Equal("Pass", Run())
+            Assert.DoesNotContain("Completed Source Catalog Build", Messages())
+            Assert.Equal("dest\a.txt,dest\sub\b.txt", Found("Same"))
+        Next
+
         Source("a.txt", "alpha two")
         Assert.Equal("Pass", Run())
         Assert.Equal("dest\a.txt", Found("Different"))
