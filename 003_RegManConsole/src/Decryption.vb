@@ -12,24 +12,26 @@ Module Decryption
         'Create an ICryptoTransform that can be used to decrypt the data
         Dim desdecrypt As ICryptoTransform = mAes.CreateDecryptor(key, IV)
 
-        Dim fsread As New FileStream(strInputFile, FileMode.Open, FileAccess.Read)
-        Dim fswrite As New FileStream(strOutputFile, FileMode.Create, FileAccess.Write)
-        Dim decryptStream As New CryptoStream(fswrite, desdecrypt, CryptoStreamMode.Write)
-        Dim bytearrayinput(1023) As Byte
-        Dim numBytesRead As Integer = 0
-        Dim lngTtlRead As Long = 0
+        Using fsread As New FileStream(strInputFile, FileMode.Open, FileAccess.Read)
+            Using fswrite As New FileStream(strOutputFile, FileMode.Create, FileAccess.Write)
+                Dim decryptStream As New CryptoStream(fswrite, desdecrypt, CryptoStreamMode.Write)
+                Dim bytearrayinput(1023) As Byte
+                Dim numBytesRead As Integer = 0
+                Dim lngTtlRead As Long = 0
 
-        Do Until lngTtlRead >= fsread.Length
-            numBytesRead = fsread.Read(bytearrayinput, 0, 1024)
-            decryptStream.Write(bytearrayinput, 0, numBytesRead)
-            lngTtlRead = lngTtlRead + numBytesRead
-        Loop
-        decryptStream.Close()
-        decryptStream.Dispose()
-        fsread.Close()
-        fsread.Dispose()
-        fswrite.Close()
-        fswrite.Dispose()
+                Do Until lngTtlRead >= fsread.Length
+                    numBytesRead = fsread.Read(bytearrayinput, 0, 1024)
+                    decryptStream.Write(bytearrayinput, 0, numBytesRead)
+                    lngTtlRead = lngTtlRead + numBytesRead
+                Loop
+                decryptStream.Close()
+                decryptStream.Dispose()
+                fsread.Close()
+                fsread.Dispose()
+                fswrite.Close()
+                fswrite.Dispose()
+            End Using
+        End Using
 
     End Sub
 

@@ -44,6 +44,7 @@ Module Module1
                     For intX = 0 To strArray.Length - 1
                         If Trim(strArray(intX).ToLower).StartsWith("file") Then
                             Dim strArray2() As String = Trim(strArray(intX)).Split("=")
+                            If strArray2.Length < 2 Then Exit For
                             If strArray2(1).ToLower.EndsWith("resourcelist") Then
                                 strRegFilePath = GetPWFiles(Trim(strArray2(1))).ToString
                             Else

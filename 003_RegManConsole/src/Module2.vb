@@ -51,10 +51,10 @@ Module Module2
         Try
             If IsMaxSize() Then
 
-                ' if max size has been reached then delete the current log file
+                ' if max size has been reached then delete the current log file and start a new one
                 System.IO.File.Delete(strLogPath)
 
-                Exit Sub
+                CreateLogFile()
             End If
         Catch excError As Exception
             Exit Sub
@@ -279,7 +279,7 @@ Finished:
             Loop Until intKnt > 999
             intMax = intKnt
         Catch ex As Exception
-            intMax = intKnt - 1
+            intMax = intKnt
         End Try
         Return intMax
     End Function
@@ -410,7 +410,7 @@ Finished:
 
         End Try
 
-        If dsData Is Nothing Then
+        If dsData Is Nothing OrElse dsData.Tables.Count = 0 Then
             Return -2
         End If
 
@@ -499,6 +499,7 @@ Finished:
         ' variables
         Dim objRegKey As Microsoft.Win32.RegistryKey
         Dim objRegVal As Microsoft.Win32.RegistryValueKind
+        Dim objValue As Object = strValue
 
         '                                    "HKCR,HKEY_CLASSES_ROOT,\
         '                                    "HKCU,HKEY_CURRENT_USER,\
@@ -520,12 +521,14 @@ Finished:
         Select Case strType
             Case Is = "REG_BINARY" ' Binary data in any form.
                 objRegVal = Microsoft.Win32.RegistryValueKind.Binary
+                objValue = Enumerable.Range(0, strValue.Length \ 2).Select(Function(i) Convert.ToByte(strValue.Substring(i * 2, 2), 16)).ToArray
             Case Is = "REG_DWORD" ' DWord Value
                 objRegVal = Microsoft.Win32.RegistryValueKind.DWord
             Case Is = "REG_EXPAND_SZ" ' Null-terminated string that contains unexpanded references to environment variables (for example, "%PATH%"). It will be a Unicode or ANSI string depending on whether you use the Unicode or ANSI functions. To expand the environment variable references, use the ExpandEnvironmentStrings function. String
                 objRegVal = Microsoft.Win32.RegistryValueKind.ExpandString
             Case Is = "REG_MULTI_SZ" ' Array of null-terminated strings, terminated by two null characters. MultiString
                 objRegVal = Microsoft.Win32.RegistryValueKind.MultiString
+                objValue = Split(strValue, "\0")
             Case Is = "REG_QWORD" ' QWord Value
                 objRegVal = Microsoft.Win32.RegistryValueKind.QWord
             Case Is = "REG_SZ" ' Null-terminated string, it will be a Unicode or ANSI string. String
@@ -552,7 +555,7 @@ Finished:
                         Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(strChildKey)
                         ' Create Key for the specified location
                         objRegKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(strChildKey, True)
-                        objRegKey.SetValue(strName, strValue, objRegVal)
+                        objRegKey.SetValue(strName, objValue, objRegVal)
                         If intRecord > 0 Then
                             Write2Log(EventLogEntryType.Information, "I-2-010", "RegManConsole-WriteRegistryValue()", "Adding registry setting #" & intRecord & ".", True)
                         End If
@@ -570,7 +573,7 @@ Finished:
                         Exit Sub
                     Else
                         ' Create the Key
-                        objRegKey.SetValue(strName, strValue, objRegVal)
+                        objRegKey.SetValue(strName, objValue, objRegVal)
                         If intRecord > 0 Then
                             Write2Log(EventLogEntryType.Information, "I-2-012", "RegManConsole-WriteRegistryValue()", "Adding registry setting #" & intRecord & ".", True)
                         End If
@@ -586,7 +589,7 @@ Finished:
                     objRegKey.Close()
                     Exit Sub
                 End If
-                objRegKey.SetValue(strName, strValue, objRegVal)
+                objRegKey.SetValue(strName, objValue, objRegVal)
                 If intRecord > 0 Then
                     Write2Log(EventLogEntryType.Information, "I-2-014", "RegManConsole-WriteRegistryValue()", "Editing registry setting #" & intRecord & ".", True)
                 End If
@@ -607,7 +610,7 @@ Finished:
                         Microsoft.Win32.Registry.CurrentUser.CreateSubKey(strChildKey)
                         ' Create Key for the specified location
                         objRegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(strChildKey, True)
-                        objRegKey.SetValue(strName, strValue, objRegVal)
+                        objRegKey.SetValue(strName, objValue, objRegVal)
                         If intRecord > 0 Then
                             Write2Log(EventLogEntryType.Information, "I-2-016", "RegManConsole-WriteRegistryValue()", "Adding registry setting #" & intRecord & ".", True)
                         End If
@@ -625,7 +628,7 @@ Finished:
                         Exit Sub
                     Else
                         ' Create the Key
-                        objRegKey.SetValue(strName, strValue, objRegVal)
+                        objRegKey.SetValue(strName, objValue, objRegVal)
                         If intRecord > 0 Then
                             Write2Log(EventLogEntryType.Information, "I-2-018", "RegManConsole-WriteRegistryValue()", "Adding registry setting #" & intRecord & ".", True)
                         End If
@@ -641,7 +644,7 @@ Finished:
                     objRegKey.Close()
                     Exit Sub
                 End If
-                objRegKey.SetValue(strName, strValue, objRegVal)
+                objRegKey.SetValue(strName, objValue, objRegVal)
                 If intRecord > 0 Then
                     Write2Log(EventLogEntryType.Information, "I-2-020", "RegManConsole-WriteRegistryValue()", "Editing registry setting #" & intRecord & ".", True)
                 End If
@@ -662,7 +665,7 @@ Finished:
                         Microsoft.Win32.Registry.LocalMachine.CreateSubKey(strChildKey)
                         ' Create Key for the specified location
                         objRegKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(strChildKey, True)
-                        objRegKey.SetValue(strName, strValue, objRegVal)
+                        objRegKey.SetValue(strName, objValue, objRegVal)
                         If intRecord > 0 Then
                             Write2Log(EventLogEntryType.Information, "I-2-022", "RegManConsole-WriteRegistryValue()", "Adding registry setting #" & intRecord & ".", True)
                         End If
@@ -680,7 +683,7 @@ Finished:
                         Exit Sub
                     Else
                         ' Create the Key
-                        objRegKey.SetValue(strName, strValue, objRegVal)
+                        objRegKey.SetValue(strName, objValue, objRegVal)
                         If intRecord > 0 Then
                             Write2Log(EventLogEntryType.Information, "I-2-024", "RegManConsole-WriteRegistryValue()", "Adding registry setting #" & intRecord & ".", True)
                         End If
@@ -696,7 +699,7 @@ Finished:
                     objRegKey.Close()
                     Exit Sub
                 End If
-                objRegKey.SetValue(strName, strValue, objRegVal)
+                objRegKey.SetValue(strName, objValue, objRegVal)
                 If intRecord > 0 Then
                     Write2Log(EventLogEntryType.Information, "I-2-026", "RegManConsole-WriteRegistryValue()", "Editing registry setting #" & intRecord & ".", True)
                 End If
@@ -717,7 +720,7 @@ Finished:
                         Microsoft.Win32.Registry.Users.CreateSubKey(strChildKey)
                         ' Create Key for the specified location
                         objRegKey = Microsoft.Win32.Registry.Users.OpenSubKey(strChildKey, True)
-                        objRegKey.SetValue(strName, strValue, objRegVal)
+                        objRegKey.SetValue(strName, objValue, objRegVal)
                         If intRecord > 0 Then
                             Write2Log(EventLogEntryType.Information, "I-2-028", "RegManConsole-WriteRegistryValue()", "Adding registry setting #" & intRecord & ".", True)
                         End If
@@ -735,7 +738,7 @@ Finished:
                         Exit Sub
                     Else
                         ' Create the Key
-                        objRegKey.SetValue(strName, strValue, objRegVal)
+                        objRegKey.SetValue(strName, objValue, objRegVal)
                         If intRecord > 0 Then
                             Write2Log(EventLogEntryType.Information, "I-2-030", "RegManConsole-WriteRegistryValue()", "Adding registry setting #" & intRecord & ".", True)
                         End If
@@ -751,7 +754,7 @@ Finished:
                     objRegKey.Close()
                     Exit Sub
                 End If
-                objRegKey.SetValue(strName, strValue, objRegVal)
+                objRegKey.SetValue(strName, objValue, objRegVal)
                 If intRecord > 0 Then
                     Write2Log(EventLogEntryType.Information, "I-2-032", "RegManConsole-WriteRegistryValue()", "Editing registry setting #" & intRecord & ".", True)
                 End If
@@ -772,7 +775,7 @@ Finished:
                         Microsoft.Win32.Registry.CurrentConfig.CreateSubKey(strChildKey)
                         ' Create Key for the specified location
                         objRegKey = Microsoft.Win32.Registry.CurrentConfig.OpenSubKey(strChildKey, True)
-                        objRegKey.SetValue(strName, strValue, objRegVal)
+                        objRegKey.SetValue(strName, objValue, objRegVal)
                         If intRecord > 0 Then
                             Write2Log(EventLogEntryType.Information, "I-2-034", "RegManConsole-WriteRegistryValue()", "Adding registry setting #" & intRecord & ".", True)
                         End If
@@ -790,7 +793,7 @@ Finished:
                         Exit Sub
                     Else
                         ' Create the Key
-                        objRegKey.SetValue(strName, strValue, objRegVal)
+                        objRegKey.SetValue(strName, objValue, objRegVal)
                         If intRecord > 0 Then
                             Write2Log(EventLogEntryType.Information, "I-2-036", "RegManConsole-WriteRegistryValue()", "Adding registry setting #" & intRecord & ".", True)
                         End If
@@ -806,7 +809,7 @@ Finished:
                     objRegKey.Close()
                     Exit Sub
                 End If
-                objRegKey.SetValue(strName, strValue, objRegVal)
+                objRegKey.SetValue(strName, objValue, objRegVal)
                 If intRecord > 0 Then
                     Write2Log(EventLogEntryType.Information, "I-2-038", "RegManConsole-WriteRegistryValue()", "Editing registry setting #" & intRecord & ".", True)
                 End If
@@ -1238,7 +1241,9 @@ Finished:
                 End If
             Loop
         Catch excError As Exception
+            Write2Log(EventLogEntryType.Error, "E-2-006", "RegManConsole-GetPWFiles()", excError.Message, False)
         End Try
+        objXmlReader.Close()
         objDataset.Tables.Add(objResList)
 
         ' Put everything in the correct order
@@ -1253,7 +1258,7 @@ Finished:
             strPWFiles.Append(objDataRowView(1).ToString + "|")
         Next
 
-        strPWFiles.Remove(strPWFiles.Length - 1, 1)
+        If strPWFiles.Length > 0 Then strPWFiles.Remove(strPWFiles.Length - 1, 1)
 
         Return strPWFiles
 

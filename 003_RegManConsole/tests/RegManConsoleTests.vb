@@ -93,7 +93,9 @@ Public Class RegManConsoleTests
             "HKCU\Software\Test\Deep|Skipped|new|REG_SZ|",
             "HKLM\Software\Test|Count|42|REG_DWORD|ADD;",
             "HKCR\Test\Classes|Path|%TEMP%|REG_EXPAND_SZ|ADD;",
-            "HKU\Test\Users|Big|7|REG_QWORD|ADD;"))
+            "HKU\Test\Users|Big|7|REG_QWORD|ADD;",
+            "HKCU\Software\Test\Kinds|Bin|0102ff|REG_BINARY|ADD;",
+            "HKCU\Software\Test\Kinds|Multi|a\0b|REG_MULTI_SZ|ADD;"))
 
         Assert.Equal("string:old", Value("CurrentUser", "Software\Test\Deep", "Kept"))
         Assert.Equal("string:new", Value("CurrentUser", "Software\Test\Deep", "Edited"))
@@ -110,6 +112,8 @@ Public Class RegManConsoleTests
         Assert.Equal("int:42", Value("LocalMachine", "Software\Test", "Count"))
         Assert.Equal("expand:%TEMP%", Value("ClassesRoot", "Test\Classes", "Path"))
         Assert.Equal("qword:7", Value("Users", "Test\Users", "Big"))
+        Assert.Equal("bytearray:AQL/", Value("CurrentUser", "Software\Test\Kinds", "Bin"))
+        Assert.Equal("string-array:ab", Value("CurrentUser", "Software\Test\Kinds", "Multi"))
         Assert.EndsWith("I-2-003,I-2-004,I-1-003", LogTags())
     End Sub
 
@@ -161,7 +165,7 @@ Public Class RegManConsoleTests
 
         Run("/debug=false/testing=false/mode=pw/file=" & Settings("regs.xml", "HKCU\Software\Log|Name|value|REG_SZ|ADD;"))
 
-        Assert.Equal("I-1-002,I-2-001,I-2-003,I-2-004,I-1-003", LogTags())
+        Assert.Equal("I-1-001,I-1-002,I-2-001,I-2-003,I-2-004,I-1-003", LogTags())
     End Sub
 
     <Fact>
@@ -180,8 +184,13 @@ Public Class RegManConsoleTests
         Assert.Contains("E-2-002", LogTags())
 
         File.Delete(LogPath)
-        Run("/debug=false/testing=false/mode=pw/file=" & Settings("multi.xml", "HKCU\Software\Bad|Multi|a|REG_MULTI_SZ|ADD;"))
-        Assert.Contains("E-2-005,E-2-001", LogTags())
+        Run("/debug=false/testing=false/mode=pw/file=" & Settings("empty.xml"))
+        Assert.Contains("E-2-002", LogTags())
+
+        File.Delete(LogPath)
+        File.WriteAllText(Root & "/none.resourcelist", "<ResourceListDocuments/>")
+        Run("/debug=false/testing=false/mode=pw/file=" & Win("none.resourcelist"))
+        Assert.Contains("E-2-004,E-2-003", LogTags())
     End Sub
 
     <Theory>
