@@ -403,13 +403,13 @@ Public Function CompareToDestination(ByVal UpdateDestination As Boolean, ByRef R
                 'if the folder just created is listed in the catalog as having ever been seen, add it to the results
                 If Records.TryGetValue(ePair.Key, cf) AndAlso cf.IsDirectory Then
                     cf.Status = FileStatusType.Same
-                    Results.Add(FileStatusType.Same, cf.DestFullPath, cf.FileInfo)
+                    If CompResults Then Results.Add(FileStatusType.Same, cf.DestFullPath, cf.FileInfo)
                 End If
             Else
                 'if the existing folder is listed in the catalog, add it to the results
                 If Records.TryGetValue(ePair.Key, cf) AndAlso cf.IsDirectory Then
                     cf.Status = FileStatusType.Same
-                    Results.Add(FileStatusType.Same, cf.DestFullPath, cf.FileInfo)
+                    If CompResults Then Results.Add(FileStatusType.Same, cf.DestFullPath, cf.FileInfo)
                 End If
 
                 'the suppplied folder already exists, MIRROR = destination must be kept an exact mirror of the source, delete any files not present in the source, warn on any files with different contents without an entry of them in the all-exceptions list.  Files that are the same in source and dest will be updated by being copied to dest.
@@ -533,7 +533,7 @@ Public Function CompareToDestination(ByVal UpdateDestination As Boolean, ByRef R
                             cabEx.ExtractFile(kvp.Key, cor.DestBasePath)
                         Catch ex As Exception
                             If _IgnoreInvalidCompressedFiles Then
-                                _Messages.Add("Warn: The CAB file '" & cor.DestBasePath & "' could not be extracted due to error: " & ex.Message & "; the CAB file and its contents will be ignored")
+                                Results.AddMessage("Warn: The CAB file '" & kvp.Key & "' could not be extracted due to error: " & ex.Message & "; the CAB file and its contents will be ignored")
                                 Continue For
                             Else
                                 Throw New Exception(ex.Message)
@@ -632,7 +632,7 @@ Private Function ExtractZipFiles(ByVal ContainerPath As String) As String
     Dim CurrentFileRecord As New KeyValuePair(Of String, FileRecord), LastFileRecord As KeyValuePair(Of String, FileRecord)
     LastFileRecord = New KeyValuePair(Of String, FileRecord)("Start", Nothing)
 
-    Dim ZipEx As Ionic.Zip.ZipFile
+    Dim ZipEx As Ionic.Zip.ZipFile = Nothing
 
     Dim RecordCollection As Dictionary(Of String, FileRecord)
 
@@ -669,12 +669,14 @@ Private Function ExtractZipFiles(ByVal ContainerPath As String) As String
 
         Next
 
-        ZipEx = Nothing
         Return "Pass"
     Catch exp As NullReferenceException
         Return "Fail: Could not extract file '" & CurrentFileRecord.Key & "' from container '" & ContainerPath & "'; file could not be found; NO files will be extracted from this container"
     Catch ex As Exception
         Return "Fail: Could not extract file '" & CurrentFileRecord.Key & "' from container '" & ContainerPath & "' due to error: " & ex.Message & "; NO files will be extracted from this container"
+    Finally
+        If ZipEx IsNot Nothing Then ZipEx.Dispose()
+        ZipEx = Nothing
     End Try
 
 
@@ -799,6 +801,7 @@ Private Function ValidateSevenZipFile(ByVal ResourceRec As FileRecord, ByRef Zip
             End If
         Catch ex As Exception
 
+            If Zip7 IsNot Nothing Then Zip7.Dispose()
             If ErrString = "" Then ErrString = "file '" & .SourceFullPath & "' is not a valid 7Zip file; "
             If _IgnoreInvalidCompressedFiles Then
                 _Messages.Add("Warn: (Build Source Catalog): " & ErrString & "its contents will be ignored")
@@ -984,7 +987,7 @@ Private Shared Function DeserializeFileCatalog(ByVal Path As String, ByRef Cat A
     Dim LogFile As New FileStream(Path, FileMode.Open) 'open the file for reading
     Try
 
-        BinaryFmt = New BinaryFormatter
+        BinaryFmt = New BinaryFormatter With {.Binder = New CatalogBinder}
         Cat = CType(BinaryFmt.Deserialize(LogFile), FileCatalog)
         Return "Pass"
 

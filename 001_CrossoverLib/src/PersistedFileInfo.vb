@@ -138,7 +138,7 @@ Public Class PersistedFileInfo
     Public Overrides Function GetHashcode() As Integer
         'include contents by only using fast match - not binary perfect
         'based on Microsoft guideline that says exclusive or will generally produce the best distribution
-        Return _Name.GetHashCode Xor _LastWriteTimeUtc.GetHashCode Xor _Length.GetHashCode
+        Return StringComparer.CurrentCultureIgnoreCase.GetHashCode(_Name) Xor _LastWriteTimeUtc.GetHashCode Xor _Length.GetHashCode
     End Function
 
     Public Overloads Shared Operator =(ByVal pfi As PersistedFileInfo, ByVal fi As System.IO.FileInfo) As Boolean

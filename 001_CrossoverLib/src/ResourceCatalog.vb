@@ -204,6 +204,11 @@ Public Class FileRecord
             Return FileCompResultType.SourceNotInitialized
         End If
 
+        If Other Is Nothing Then
+            Me.Status = FileStatusType.Different
+            Return FileCompResultType.DestDifferentPath
+        End If
+
         If Other.Status = FileStatusType.Unknown Then
             Return FileCompResultType.DestNotInitialized
         End If
@@ -449,10 +454,11 @@ Public Class ResourceCatalog
             Me._Status = FileStatusType.Same
 
             If Me.Count <> other.Count Then
+                Me._Status = FileStatusType.Different
                 If ShortCut Then
-                    Me._Status = FileStatusType.Different
                     Return "Pass"
                 End If
+                FiileNotFoundInDest = True
             End If
 
 
@@ -509,14 +515,14 @@ Public Class ResourceCatalog
         End If
 
         For intIndex = Index To Me.Count - 1
-            Me.Item(intIndex).Status = NewStatus
+            Me.Values(intIndex).Status = NewStatus
         Next
 
     End Sub
 
     Public Sub SetStatusAt(ByVal Index As Integer, ByVal NewStatus As FileStatusType)
 
-        If Index > Me.Count Then
+        If Index >= Me.Count Then
             Return
         End If
 
@@ -524,7 +530,7 @@ Public Class ResourceCatalog
             Return
         End If
 
-        Me.Item(Index).Status = NewStatus
+        Me.Values(Index).Status = NewStatus
 
     End Sub
 
@@ -749,10 +755,10 @@ Public Class ResourceCatalog
         Dim FileStream As New FileStream(Path, FileMode.Open)
 
         Try
-            Dim BinFormatter As New BinaryFormatter()
+            Dim BinFormatter As New BinaryFormatter() With {.Binder = New CatalogBinder}
             Cat = CType(BinFormatter.Deserialize(FileStream), ResourceCatalog)
-            Me._LastMessage = "Pass"
-            Me._Status = FileStatusType.Initialized
+            Cat._LastMessage = "Pass"
+            Cat._Status = FileStatusType.Initialized
         Catch ex As SerializationException
             Me._Status = FileStatusType.Unknown
             Me._LastMessage = "Fail: Deserialization Failed due to error: " & ex.Message
@@ -762,7 +768,7 @@ Public Class ResourceCatalog
             End If
         End Try
 
-        Return Me._LastMessage
+        Return Cat._LastMessage
 
     End Function
 

@@ -103,6 +103,16 @@ Public Class ResourceDeltaTests
             Assert.Equal("dest\a.txt,dest\sub\b.txt", Found("Same"))
         Next
 
+        ' Catalog files that hold anything but a catalog are refused, and both are rebuilt.
+        For Each Catalog As String In {"Source Catalog.xov", "Last Resource Catalog.xov"}
+            Using Stream As FileStream = File.Create(Root & "/list/" & Catalog)
+                Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(Stream, New Version(1, 2))
+            End Using
+        Next
+        Assert.Equal("Pass", Run())
+        Assert.Contains("resource catalog could not be loaded for comparison due to error: Deserialization Failed due to error: the type 'System.Version'", Messages())
+        Assert.Contains("is damaged (Error: Deserialization Failed due to error: the type 'System.Version'", Messages())
+
         Source("a.txt", "alpha two")
         Assert.Equal("Pass", Run())
         Assert.Equal("dest\a.txt", Found("Different"))
