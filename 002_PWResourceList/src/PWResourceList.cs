@@ -103,19 +103,20 @@ namespace PWResourceList
             try
             {
                 RegistryKey localKey = Registry.LocalMachine;
-                RegistryKey subKey = localKey.OpenSubKey(sKey);
-
-                if (subKey != null)
+                using (RegistryKey subKey = localKey.OpenSubKey(sKey))
                 {
-                    if (subKey.GetValue(sSubKey.ToString()) != null)
+                    if (subKey != null)
                     {
-                        return (subKey.GetValue(sSubKey.ToString()).ToString());
+                        if (subKey.GetValue(sSubKey.ToString()) != null)
+                        {
+                            return (subKey.GetValue(sSubKey.ToString()).ToString());
+                        }
+                        else
+                            return("");
                     }
                     else
-                        return("");
+                        return ("");
                 }
-                else
-                    return ("");
 
             }
             catch (Exception e)
@@ -164,7 +165,7 @@ namespace PWResourceList
                 if ((sAttributeName != null) && (sAttributeName.Length > 0))
                     xmlNode.SetAttribute(sAttributeName, sAttributeValue);
 
-                xmlNode.InnerText = CleanUpString(sValue);
+                xmlNode.InnerText = sValue;
 
                 parentElement.AppendChild(xmlNode);
             }
@@ -280,7 +281,7 @@ namespace PWResourceList
                 }
                 else
                 {
-                    MessageBox.Show(PWWrapper.aaApi_GetLastErrorMessage(),"Failed to checkout File", MessageBoxButtons.YesNo, MessageBoxIcon.Question);
+                    MessageBox.Show(PWWrapper.aaApi_GetLastErrorMessage(),"Failed to checkout File", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return false;
                 }
 
@@ -543,6 +544,7 @@ namespace PWResourceList
                         PWWrapper.aaApi_GetProjectNamePath(iRichCount, false, '\\', szProjectPath, 2048);
 
                     }
+                    PWWrapper.aaApi_DmsDataBufferFree(bufferRichProject);
                 }
 
                  int bufferLength = 5;
@@ -727,7 +729,7 @@ namespace PWResourceList
                                 {
                                     sSDR = @"/SDR=""" + szLocalPath + sFileName.Trim() + @"""";
                                 }
-                                if (Right(sFileName.Trim(), sProjectNo.Length + 4).ToLower() == sProjectNo + ".xls")
+                                if (Right(sFileName.Trim(), sProjectNo.Length + 4).ToLower() == sProjectNo.ToLower() + ".xls")
                                 {
                                     sPROJXLS = @"/PROJXLS=""" + szProjPath + sFileName.Trim() + @"""";
                                 }
@@ -799,6 +801,8 @@ namespace PWResourceList
                                     RexampleProcess.StartInfo.CreateNoWindow = true;
 
                                 RexampleProcess.Start();
+                                if (RexampleProcess.StartInfo.RedirectStandardOutput)
+                                    RexampleProcess.StandardOutput.ReadToEnd();
                                 while (!RexampleProcess.HasExited)
                                 {
                                     Thread.Sleep(1000);
@@ -1434,6 +1438,7 @@ namespace PWResourceList
                 if (bufferRichProject != IntPtr.Zero)
                 {
                     isRichProject = "true";
+                    PWWrapper.aaApi_DmsDataBufferFree(bufferRichProject);
                 }
 
                 //setup the initial asbtracts

@@ -39,10 +39,10 @@ public class PWResourceListTests : IDisposable
             File.WriteAllBytes(session.Root + "/store/" + id + name, aes.CreateEncryptor(new byte[32], new byte[16]).TransformFinalBlock(plain, 0, plain.Length));
     }
 
-    // It runs for a second, so the progress form is up a while.
+    // It runs for a second, so the progress form is up a while, and writes more than a pipe holds.
     void ExecuteDocument(int id)
     {
-        session.Document(id, "run.sh", "#!/bin/sh\nsleep 1\necho ran >> \"$(dirname \"$0\")/../ran.log\"\n");
+        session.Document(id, "run.sh", "#!/bin/sh\nsleep 1\nhead -c 200000 /dev/zero\necho ran >> \"$(dirname \"$0\")/../ran.log\"\n");
         Run("chmod", "+x " + id + "run.sh", session.Root + "/store");
     }
 
@@ -65,7 +65,7 @@ public class PWResourceListTests : IDisposable
         Run("gcab", "-c ../store/4pack.cab top.txt sub/inner.txt", pack);
         ExecuteDocument(5);
         session.Document(6, "survey.sdr", "sdr");
-        session.Document(7, "10045.xls", "xls");
+        session.Document(7, "B10045.xls", "xls");
         session.ResourceList(1, "7|6|Other|", "2|1|Other|", "3|2|RegmanXML|", "4|3|CAB|", "5|4|Execute|EveryTime", "6|5|Other|");
         int black = -1;
         var looker = new Thread(() => black = Session.BlackPixels("ResourceList"));
@@ -77,7 +77,7 @@ public class PWResourceListTests : IDisposable
         Assert.InRange(black, 0, 3600);
 
         var list = XDocument.Load(session.Work + "Project.resourcelist");
-        Assert.Equal(new[] { "10045.xls", "notes.txt", "regs.xml", "pack.cab", "run.sh", "survey.sdr" },
+        Assert.Equal(new[] { "B10045.xls", "notes.txt", "regs.xml", "pack.cab", "run.sh", "survey.sdr" },
             list.Root.Elements("Document").Select(d => (string)d.Element("Local").Attribute("FileName")));
         XElement notes = list.Root.Elements("Document").Elements("Local").First(l => (string)l.Attribute("FileName") == "notes.txt");
         Assert.Equal("\\tmp\\PROJ\\" + session.Rich + "\\Design\\", (string)notes.Attribute("FileDestinationLocation"));
@@ -85,8 +85,8 @@ public class PWResourceListTests : IDisposable
         Assert.Equal("notes", File.ReadAllText(session.Work + "notes.txt"));
         Assert.Equal("string:from regs", session.Registry("Software\\PWTest", "Name"));
         string sdr = "/SDR=\"\\tmp\\PROJ\\" + session.Rich + "\\Design\\survey.sdr\"";
-        string xls = "/PROJXLS=\"" + (session.Root + "/work/ds/" + session.Rich + "/Design/").Replace('/', '\\') + "10045.xls\"";
-        Assert.Equal("string:" + sdr + " " + xls + " /projnum=\"10045\"", session.Registry("Software\\EVROVEX HILL\\ProjectWise\\acad", "CommandLine"));
+        string xls = "/PROJXLS=\"" + (session.Root + "/work/ds/" + session.Rich + "/Design/").Replace('/', '\\') + "B10045.xls\"";
+        Assert.Equal("string:" + sdr + " " + xls + " /projnum=\"B10045\"", session.Registry("Software\\EVROVEX HILL\\ProjectWise\\acad", "CommandLine"));
         Assert.Equal(1, Executions());
         Assert.Equal("notes", File.ReadAllText(session.Dest + "notes.txt"));
         Assert.Equal("inner", File.ReadAllText(session.Dest + "sub/inner.txt"));

@@ -9,7 +9,7 @@ using System.Xml.Linq;
 using Xunit;
 
 // A datasource for the ProjectWise stand-in and runs of the example host against it, under Xvfb.
-// Projects: 1 the rich project (a unique name, number 10045), 2 "Design" below it. SystemDrive is
+// Projects: 1 the rich project (a unique name, number B10045), 2 "Design" below it. SystemDrive is
 // "\tmp", so the synced files land in /tmp/PROJ/<rich>/Design. Message boxes and forms are
 // answered through the UI with xdotool.
 public sealed class Session : IDisposable
@@ -26,7 +26,7 @@ public sealed class Session : IDisposable
             File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, file), Root + "/pw/bin/" + file);
         datasource = new XDocument(new XElement("Datasource", new XAttribute("Name", "srv:ds"), new XAttribute("WorkingDirectory", "work"), new XAttribute("ProjectWisePath", "pw"),
             new XElement("Project", new XAttribute("Id", 1), new XAttribute("Name", Rich), new XAttribute("Parent", 0), new XAttribute("Rich", "true"),
-                new XElement("Property", new XAttribute("Name", "PROJECT_Project_Number"), "10045"),
+                new XElement("Property", new XAttribute("Name", "PROJECT_Project_Number"), "B10045"),
                 new XElement("Property", new XAttribute("Name", "PROJECT_Project_Name"), "Bridge")),
             new XElement("Project", new XAttribute("Id", 2), new XAttribute("Name", "Design"), new XAttribute("Parent", 1))));
         Save();
