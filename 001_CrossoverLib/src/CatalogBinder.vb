@@ -9,7 +9,7 @@ Friend Class CatalogBinder
 
     Private Shared ReadOnly Containers() As String = {"System.Collections.Generic.Dictionary`2", "System.Collections.Generic.KeyValuePair`2",
         "System.Collections.Generic.List`1", "System.Collections.Generic.SortedList`2", "System.Collections.Generic.GenericComparer`1",
-        "System.Collections.Generic.GenericEqualityComparer`1", "System.CultureAwareComparer"}
+        "System.CultureAwareComparer"}
 
     Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
         Dim Found As Type = Type.GetType(typeName & ", " & assemblyName)
