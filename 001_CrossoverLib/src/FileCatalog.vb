@@ -27,7 +27,7 @@ Public Class FileCatalog
         End Set
     End Property
 
-    Private ReadOnly _CatalogVersion As String = "1.2"
+    Private ReadOnly _CatalogVersion As String = My.Resources.SourceCatalogCurrentVersion
     Public ReadOnly Property CatalogVersion() As String
         Get
             Return _CatalogVersion
@@ -52,7 +52,6 @@ End Sub
 Function ValidateResourceList(ByVal ResourceListPath As String) As String
 
     Dim fi As System.IO.FileInfo
-    Dim ErrorStr As String = ""
 
     If _ResourceFileInfo Is Nothing Then Return "Fail"
 
@@ -67,10 +66,9 @@ End Function
     Private Function AddRecord(ByVal ResourceRecord As FileRecord, Optional ByVal NewStatus As FileStatusType = FileStatusType.Same) As String
 
         Dim rec As FileRecord = Nothing
-        Dim SrcFolderCompressionSize As Long
+        Dim FolderFileCount As Long
         Dim curValue As Long
         Dim FolderExists As Boolean
-        Dim path As String = Nothing
 
         If NewStatus <> FileStatusType.Same Then ResourceRecord.Status = NewStatus
 
@@ -84,11 +82,11 @@ End Function
             FolderExists = Folders.TryGetValue(ResourceRecord.DestFolderPath, curValue)
 
             'add count of files to size of DirectoryInfo.Length is meaningless for directories, files within them MUST be counted
-            SrcFolderCompressionSize = IIf(ResourceRecord.IsDirectory, 0, 1)
+            FolderFileCount = IIf(ResourceRecord.IsDirectory, 0, 1)
             If FolderExists Then
-                If SrcFolderCompressionSize > 0 Then Folders(ResourceRecord.DestFolderPath) = curValue + SrcFolderCompressionSize
+                If FolderFileCount > 0 Then Folders(ResourceRecord.DestFolderPath) = curValue + FolderFileCount
             Else
-                Folders.Add(ResourceRecord.DestFolderPath, SrcFolderCompressionSize)
+                Folders.Add(ResourceRecord.DestFolderPath, FolderFileCount)
                 curValue = Folders(ResourceRecord.DestFolderPath)
             End If
         End If
@@ -113,12 +111,10 @@ Private _CurCompressionSet As CompressionRecords
 Public FileCount As Integer
 Public FileCount2 As Integer
 
-Public Function Build(ByRef Resource As ResourceCatalog, ByRef MirrorExeptions As List(Of String), ByRef Messages As List(Of String)) As String
+Public Function Build(ByRef Resource As ResourceCatalog, ByRef MirrorExceptions As List(Of String), ByRef Messages As List(Of String)) As String
 
     Dim ErrorStr As String = ""
     Dim CabExtractor As New CabLib.Extract
-    Dim ch As Extract.kHeaderInfo = Nothing
-    Dim cfdT As Extract.kCabinetInfo = Nothing
     Dim ArchivedFiles As ReadOnlyCollection(Of ArchiveFileInfo)
 
     Dim exidx As String = ""
@@ -163,7 +159,7 @@ Public Function Build(ByRef Resource As ResourceCatalog, ByRef MirrorExeptions A
         Else : ContainedUpdates.Clear()
         End If
 
-        InitializeExceptions(MirrorExeptions)
+        InitializeExceptions(MirrorExceptions)
 
         'fet info on the source resource list file
         _ResourceFileInfo = New PersistedFileInfo(New System.IO.FileInfo(Resource.ResourceListPath))
@@ -313,7 +309,6 @@ Public Function Build(ByRef Resource As ResourceCatalog, ByRef MirrorExeptions A
         rtnStr = ex.Message
     Finally
         CabExtractor = Nothing
-        ch = Nothing
     End Try
 
     Messages.AddRange(_Messages)
@@ -347,7 +342,7 @@ Public Shared Function Open(ByVal CatalogType As CatalogType, ByRef Catalog As F
             End If
         End If
 
-        Catalog.SuplementExceptions(MirrorExceptions)
+        Catalog.SupplementExceptions(MirrorExceptions)
         Return ErrorStr
     Catch ex As Exception
         Return "Fail: " & ex.Message
@@ -443,22 +438,22 @@ Public Function CompareToDestination(ByVal UpdateDestination As Boolean, ByRef R
                     ExceptionFoldersWCMatch.Add(cfDir.FullName, "")
                 End If
 
-                For Each fedFileObject As System.IO.FileSystemInfo In cfDir.GetFileSystemInfos
-                    If TypeOf fedFileObject Is System.IO.FileInfo Then
+                For Each DestFileObject As System.IO.FileSystemInfo In cfDir.GetFileSystemInfos
+                    If TypeOf DestFileObject Is System.IO.FileInfo Then
 
                         'if the destination file is not present in the source resource catalog, delete it
-                        RecordFound = Records.TryGetValue(fedFileObject.FullName, cf)
+                        RecordFound = Records.TryGetValue(DestFileObject.FullName, cf)
                         If RecordFound = False Then
                             'add info about the missing file to the results
                             If CompResults AndAlso Not ExceptionFolderExists Then
-                                Results.Add(FileStatusType.Extra, fedFileObject.FullName, New PersistedFileInfo(CType(fedFileObject, System.IO.FileInfo)))
+                                Results.Add(FileStatusType.Extra, DestFileObject.FullName, New PersistedFileInfo(CType(DestFileObject, System.IO.FileInfo)))
                             End If
-                            If UpdateDestination And Not ExceptionFolderExists Then DeleteFile(fedFileObject.FullName, Results)
+                            If UpdateDestination And Not ExceptionFolderExists Then DeleteFile(DestFileObject.FullName, Results)
                         Else
                             'determine what the status should be based on reality rather than FileRecord's internal status, then add it to the comparison results
-                            DestFileStatus = cf.CompareToDestination(CType(fedFileObject, System.IO.FileInfo))
+                            DestFileStatus = cf.CompareToDestination(CType(DestFileObject, System.IO.FileInfo))
                             If CompResults Then Results.Add(DestFileStatus, cf.DestFullPath, cf.FileInfo) 'add the item (by reference) to the destination comparison results
-                            If UpdateDestination AndAlso DestFileStatus = FileStatusType.Extra Then DeleteFile(fedFileObject.FullName, Results) 'a delete directive removes the file
+                            If UpdateDestination AndAlso DestFileStatus = FileStatusType.Extra Then DeleteFile(DestFileObject.FullName, Results) 'a delete directive removes the file
                         End If
                     End If
                 Next
@@ -589,7 +584,6 @@ End Function
 
 Private Function ExtractSevenZipFiles(ByVal ContainerPath As String) As String
 
-    Dim ErrorStr As String
     Dim Src7z As SevenZipExtractor = Nothing
     Dim RecordCollection As Dictionary(Of String, FileRecord)
 
@@ -623,10 +617,9 @@ End Function
 
 Private Function ExtractZipFiles(ByVal ContainerPath As String) As String
 
-    Dim ErrorStr As String
     Dim ts As TimeSpan
     Dim ZipStream As New StringWriter
-    Dim ClusterFileDateUTC As DateTime
+    Dim ExtractedFileDateUTC As DateTime
 
     'CurrentFileRecord holds the record of the file currently being extracted from the zip
     Dim CurrentFileRecord As New KeyValuePair(Of String, FileRecord), LastFileRecord As KeyValuePair(Of String, FileRecord)
@@ -663,9 +656,9 @@ Private Function ExtractZipFiles(ByVal ContainerPath As String) As String
                 .Extract(CurrentFileRecord.Value.DestBasePath, ExtractExistingFileAction.OverwriteSilently)
             End With
             'Get the last date modified of the file currently extracted from the Zip file
-            ClusterFileDateUTC = File.GetLastWriteTimeUtc(CurrentFileRecord.Value.DestFullPath)
-            ts = ClusterFileDateUTC - CurrentFileRecord.Value.FileDateUTC 'files from a Zip container are timezone corrected
-            If ts.Ticks <> 0 Then File.SetLastWriteTimeUtc(CurrentFileRecord.Value.DestFullPath, ClusterFileDateUTC.AddTicks(-ts.Ticks))
+            ExtractedFileDateUTC = File.GetLastWriteTimeUtc(CurrentFileRecord.Value.DestFullPath)
+            ts = ExtractedFileDateUTC - CurrentFileRecord.Value.FileDateUTC 'files from a Zip container are timezone corrected
+            If ts.Ticks <> 0 Then File.SetLastWriteTimeUtc(CurrentFileRecord.Value.DestFullPath, ExtractedFileDateUTC.AddTicks(-ts.Ticks))
 
         Next
 
@@ -717,7 +710,7 @@ Private Sub InitializeExceptions(ByVal MirrorExceptions As List(Of String))
 
 End Sub
 
-Private Sub SuplementExceptions(ByVal MirrorExceptions As List(Of String))
+Private Sub SupplementExceptions(ByVal MirrorExceptions As List(Of String))
 
     Dim path As String = ""
     Dim WildCard As String = ""
@@ -741,7 +734,6 @@ End Sub
 
 Private Function ValidateZipFile(ByVal ResourceRec As FileRecord) As String
 
-    Dim ZipStream As New StringWriter
 
     With ResourceRec
 
@@ -764,7 +756,6 @@ End Function
 
 Private Function ValidateSevenZipFile(ByVal ResourceRec As FileRecord, ByRef Zip7 As SevenZipExtractor) As String
 
-    Dim ZipStream As New StringWriter
     Dim CompressionMethod As String = ""
     Dim ErrString As String = ""
 
@@ -820,7 +811,6 @@ Private Function ValidateCABFile(ByVal CabExtractor As Extract, ByVal ResourceRe
 
     'verify the file is valid
     Dim ch As Extract.kHeaderInfo = Nothing
-    Dim fid As Extract.kCabinetInfo = Nothing
 
     With ResourceRec 'the file is known to be invalid if the call to .IsFileCabinet returns false
 
@@ -957,10 +947,10 @@ End Function
 
 Private Shared Function SerializeFileCatalog(ByVal Location As String, ByVal Cat As FileCatalog) As String
     Dim ErrorStr As String
-    Dim LogFile As IO.FileStream
+    Dim CatalogFile As IO.FileStream
     If File.Exists(Location) Then
-        LogFile = New IO.FileStream(Location, FileMode.Truncate) 'truncate overwrites of all contents
-    Else : LogFile = New IO.FileStream(Location, FileMode.Create)
+        CatalogFile = New IO.FileStream(Location, FileMode.Truncate) 'truncate overwrites of all contents
+    Else : CatalogFile = New IO.FileStream(Location, FileMode.Create)
     End If
 
     Dim BinaryFmt As New BinaryFormatter
@@ -970,12 +960,12 @@ Private Shared Function SerializeFileCatalog(ByVal Location As String, ByVal Cat
     Try
 
         'write the object to disk
-        BinaryFmt.Serialize(LogFile, Cat)
+        BinaryFmt.Serialize(CatalogFile, Cat)
 
     Catch exp As SerializationException
         ErrorStr = "Fail: Serialization Failed due to error: " & exp.Message
     Finally
-        If LogFile IsNot Nothing Then LogFile.Close()
+        If CatalogFile IsNot Nothing Then CatalogFile.Close()
     End Try
 
     Return ErrorStr
@@ -984,17 +974,17 @@ End Function
 
 Private Shared Function DeserializeFileCatalog(ByVal Path As String, ByRef Cat As FileCatalog) As String
     Dim BinaryFmt As BinaryFormatter
-    Dim LogFile As New FileStream(Path, FileMode.Open) 'open the file for reading
+    Dim CatalogFile As New FileStream(Path, FileMode.Open) 'open the file for reading
     Try
 
         BinaryFmt = New BinaryFormatter With {.Binder = New CatalogBinder}
-        Cat = CType(BinaryFmt.Deserialize(LogFile), FileCatalog)
+        Cat = CType(BinaryFmt.Deserialize(CatalogFile), FileCatalog)
         Return "Pass"
 
     Catch exp As SerializationException
         Return "Fail: Deserialization Failed due to error: " & exp.Message
     Finally
-        If LogFile IsNot Nothing Then LogFile.Close()
+        If CatalogFile IsNot Nothing Then CatalogFile.Close()
     End Try
 
 End Function

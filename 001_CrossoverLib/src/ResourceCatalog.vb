@@ -382,7 +382,7 @@ Public Class ResourceCatalog
     Private Sub New(ByVal ResourceListPath As String, ByVal ListType As String)
         Me._ResourceListPath = ResourceListPath
         Me.DestinationKeys = New Dictionary(Of String, Integer)(StringComparer.InvariantCultureIgnoreCase)
-        Me._CatalogVersion = "1.2"
+        Me._CatalogVersion = My.Resources.ResourceCatalogCurrentVersion
     End Sub
 
 
@@ -442,7 +442,7 @@ Public Class ResourceCatalog
     Public Function CompareTo(ByVal other As ResourceCatalog, ByVal ShortCut As Boolean) As String
 
         Dim intIndex As Integer
-        Dim FiileNotFoundInDest As Boolean = False
+        Dim FileNotFoundInDest As Boolean = False
         Dim CompResult As FileCompResultType
 
         Try
@@ -458,13 +458,13 @@ Public Class ResourceCatalog
                 If ShortCut Then
                     Return "Pass"
                 End If
-                FiileNotFoundInDest = True
+                FileNotFoundInDest = True
             End If
 
 
             For intIndex = 0 To Me.Count - 1
 
-                If FiileNotFoundInDest Then
+                If FileNotFoundInDest Then
                     CompResult = Me.ElementAt(intIndex).Value.CompareTo(other.ItemByDestPath(Me.ElementAt(intIndex).Value.DestFullPath), True)
                 Else
                     CompResult = Me.ElementAt(intIndex).Value.CompareTo(other.ElementAt(intIndex).Value, True)
@@ -475,7 +475,7 @@ Public Class ResourceCatalog
                     Me._Status = FileStatusType.Different
                     If ShortCut Then Return "Pass"
                     If CompResult = FileCompResultType.DestDifferentPath Then
-                        FiileNotFoundInDest = True
+                        FileNotFoundInDest = True
                     End If
                 End If
 

@@ -12,14 +12,14 @@ Public Class ResourceDelta
     Private _ResourceListFileName As String
     Private _SrcCatalogFullPath As String
     Private SourceCatalog As FileCatalog
-    Private _IgnoreInvalidCABs As Boolean
+    Private _IgnoreInvalidCompressedFiles As Boolean
     Private _StartupMessages As Boolean
     Public Property IgnoreInvalidCompressedFiles() As Boolean
         Get
-            Return _IgnoreInvalidCABs
+            Return _IgnoreInvalidCompressedFiles
         End Get
         Set(ByVal value As Boolean)
-            _IgnoreInvalidCABs = value
+            _IgnoreInvalidCompressedFiles = value
         End Set
     End Property
     ''' <summary>
@@ -73,14 +73,9 @@ Public Class ResourceDelta
     ''' returned by FileCatalog.CompareToDestination() so the caller can interpret the results.</returns>
     ''' <remarks></remarks>
     Public Function Compare(ByRef Results As ComparisonResults, ByVal CompareOnly As Boolean, ByVal MirrorSubFolders As Boolean, ByVal MirrorExceptions As List(Of String)) As String
-        Dim Status As FileCompResultType
-        Dim ErrorCode As String
         Dim ResourceCatalog As ResourceCatalog = Nothing
         Dim LastResourceCatalog As ResourceCatalog = Nothing
 
-        ErrorCode = ""
-        Status = FileCompResultType.SourceNotInitialized
-        Dim IsFirstCatalog As Boolean
         Dim MessageStatus As String
         Dim ReturnValue As String = ""
         Try
@@ -112,11 +107,10 @@ Public Class ResourceDelta
                 Case "Warn"
                     Results.AddMessage(ResourceCatalog.LastMessage)
             End Select
-            IsFirstCatalog = True 'set the default value
             ' When a saved catalog exists it is compared with the one just read. The current
             ' catalog is written to the default resource catalog file whenever they differ, the
             ' saved one cannot be read, or its version is not current.
-            If System.IO.File.Exists(_ResourceListFolderPath + "Last Resource Catalog.xov") Then
+            If System.IO.File.Exists(_ResourceListFolderPath + My.Resources.ResourceCatalogDefaultFileName) Then
                 'read the Last Resource Catalog
                 ResourceCatalog.Open(CatalogStorageType.Binary, _ResourceListFolderPath + My.Resources.ResourceCatalogDefaultFileName, LastResourceCatalog)
                 'verify that the Last Resource Catalog was successfully read
@@ -159,7 +153,7 @@ Public Class ResourceDelta
             End If
             'step 1: look for a catalog
             ReturnValue = FileCatalog.Open(CatalogType.Source, SourceCatalog, _SrcCatalogFullPath, MirrorExceptions)
-            SourceCatalog.IgnoreInvalidCompressedFiles = _IgnoreInvalidCABs
+            SourceCatalog.IgnoreInvalidCompressedFiles = _IgnoreInvalidCompressedFiles
             ' The source catalog is kept only when it opened with neither warning nor failure and
             ' has the current version. Anything else leads to a rebuild from the resource catalog.
             MessageStatus = Mid(ReturnValue, 1, 4)
@@ -176,7 +170,7 @@ Public Class ResourceDelta
             End If
             'the version is incompatible or there is a warning; create a compatible version
             SourceCatalog = New FileCatalog
-            SourceCatalog.IgnoreInvalidCompressedFiles = _IgnoreInvalidCABs
+            SourceCatalog.IgnoreInvalidCompressedFiles = _IgnoreInvalidCompressedFiles
             ' Build adds its notes to Messages. They are copied to Results and cleared so later
             ' notes are not reported twice.
             ReturnValue = SourceCatalog.Build(ResourceCatalog, MirrorExceptions, Messages)
@@ -240,8 +234,8 @@ MoveToPass:
             ReturnValue = "Fail: (ResourceDelta Compare): Comparison failed due to error: " & ex.Message
         Finally
             'make sure the next comparison will be done by "throwing away" the last resource catalog
-            If ReturnValue <> "Pass" AndAlso System.IO.File.Exists(_ResourceListFolderPath + "Last Resource Catalog.xov") Then
-                System.IO.File.Delete(_ResourceListFolderPath + "Last Resource Catalog.xov")
+            If ReturnValue <> "Pass" AndAlso System.IO.File.Exists(_ResourceListFolderPath + My.Resources.ResourceCatalogDefaultFileName) Then
+                System.IO.File.Delete(_ResourceListFolderPath + My.Resources.ResourceCatalogDefaultFileName)
             End If
         End Try
         Return ReturnValue
