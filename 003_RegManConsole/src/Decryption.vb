@@ -10,11 +10,11 @@ Module Decryption
         Dim key() As Byte = New Byte(31) {}
         Dim IV() As Byte = New Byte(15) {}
         'Create an ICryptoTransform that can be used to decrypt the data
-        Dim desdecrypt As ICryptoTransform = mAes.CreateDecryptor(key, IV)
+        Dim aesdecrypt As ICryptoTransform = mAes.CreateDecryptor(key, IV)
 
         Using fsread As New FileStream(strInputFile, FileMode.Open, FileAccess.Read)
             Using fswrite As New FileStream(strOutputFile, FileMode.Create, FileAccess.Write)
-                Dim decryptStream As New CryptoStream(fswrite, desdecrypt, CryptoStreamMode.Write)
+                Dim decryptStream As New CryptoStream(fswrite, aesdecrypt, CryptoStreamMode.Write)
                 Dim bytearrayinput(1023) As Byte
                 Dim numBytesRead As Integer = 0
                 Dim lngTtlRead As Long = 0

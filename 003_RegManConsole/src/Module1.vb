@@ -1,7 +1,7 @@
 Module Module1
 
     Public strComputerID As String = Environ("COMPUTERNAME")
-    Public strProjDir As String = System.IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location).ToString & "\"
+    Public strProjDir As String = System.IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location) & "\"
     Public strRegFilePath As String = Nothing
     Public blnDebug As Boolean = False
     Public blnTesting As Boolean = False

@@ -72,7 +72,7 @@ Module Module2
         objRoot = objXMLDoc.Item("LOG")
         objEntry = objXMLDoc.CreateElement("ENTRY")
         objUTCDateTime = objXMLDoc.CreateElement("UTCDATE")
-        objUTCDateTime.InnerText = Format$(System.DateTime.Now.ToUniversalTime, "MM\/dd\/yyyy HH:mm:ss").ToString
+        objUTCDateTime.InnerText = Format$(System.DateTime.Now.ToUniversalTime, "MM\/dd\/yyyy HH:mm:ss")
         objEntry.AppendChild(objUTCDateTime)
         objComputerID = objXMLDoc.CreateElement("COMPUTERID")
         objComputerID.InnerText = strComputerID
