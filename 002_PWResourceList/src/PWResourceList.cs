@@ -83,8 +83,7 @@ namespace PWResourceList
                         {
                             if (childNode.Attributes["Name"].Value == sName)
                             {
-                                string sReturn = childNode.InnerText;
-                                return sReturn;
+                                return childNode.InnerText;
                             }
 
                         }
@@ -107,9 +106,9 @@ namespace PWResourceList
                 {
                     if (subKey != null)
                     {
-                        if (subKey.GetValue(sSubKey.ToString()) != null)
+                        if (subKey.GetValue(sSubKey) != null)
                         {
-                            return (subKey.GetValue(sSubKey.ToString()).ToString());
+                            return (subKey.GetValue(sSubKey).ToString());
                         }
                         else
                             return("");
@@ -133,9 +132,9 @@ namespace PWResourceList
             try 
 			{
                 RegistryKey localKey = Registry.CurrentUser.CreateSubKey(REGISTRY_KEY);
-                RegistryKey subKey = localKey.CreateSubKey(sKey.ToString());
+                RegistryKey subKey = localKey.CreateSubKey(sKey);
 
-                subKey.SetValue(sSubKey.ToString(), sSubKeyValue.ToString());
+                subKey.SetValue(sSubKey, sSubKeyValue);
 
                 subKey.Close();
                 localKey.Close();
@@ -246,9 +245,9 @@ namespace PWResourceList
             try
             {
                 int bufferLength = 1024;
-                StringBuilder emvBuilder = new StringBuilder(bufferLength);
+                StringBuilder envBuilder = new StringBuilder(bufferLength);
                 uint bufferSize;
-                bufferSize = PWWrapper.GetEnvironmentVariable("chResourceList", emvBuilder, (uint)bufferLength);
+                bufferSize = PWWrapper.GetEnvironmentVariable("chResourceList", envBuilder, (uint)bufferLength);
                 if (bufferSize > 0)
                 {
                     MessageBox.Show("The ResourecList Editor is already open. Please close first.", 
@@ -349,7 +348,7 @@ namespace PWResourceList
                 {
                     if (PWWrapper.aaApi_DmsDataBufferGetCount(bufferRichProject) == 1)
                     {
-                        int iRichCount = PWWrapper.aaApi_DmsDataBufferGetNumericProperty(bufferRichProject, 1, 0);
+                        int iRichProjectNo = PWWrapper.aaApi_DmsDataBufferGetNumericProperty(bufferRichProject, 1, 0);
                         int iCurrentProject = iProjectNo;
                         int iParentProject = 0;
                         while (iCurrentProject != 0)
@@ -358,14 +357,13 @@ namespace PWResourceList
                             if (iCount > 0)
                             {
                                 boolDocFound = true;
-                                int iDocumentNowe = PWWrapper.aaApi_GetDocumentId(0);
+                                int iInstructionsDocNo = PWWrapper.aaApi_GetDocumentId(0);
                                 string sIsCopySynced = "false";
-                                if (PWWrapper.aaApi_IsDocumentCopyUpToDate(iCurrentProject, iDocumentNowe))
+                                if (PWWrapper.aaApi_IsDocumentCopyUpToDate(iCurrentProject, iInstructionsDocNo))
                                     sIsCopySynced = "true";
 
-                                string sPath = null;
                                 StringBuilder strPath = new StringBuilder(1024);
-                                bool bCopied = PWWrapper.aaApi_CopyOutDocument(iCurrentProject, iDocumentNowe, sPath, strPath, strPath.Capacity);
+                                bool bCopied = PWWrapper.aaApi_CopyOutDocument(iCurrentProject, iInstructionsDocNo, null, strPath, strPath.Capacity);
                                 
                                 // Set sTest with Environment Variable for VBA/Macro check to exsits
                                 int bufferLength = 6;
@@ -377,18 +375,16 @@ namespace PWResourceList
                                     frmBrowser frmBrowser = new frmBrowser(strPath.ToString());
                                     frmBrowser.ShowDialog();
                                 }
-                                uint bufferSize;
-
-                                bufferSize = PWWrapper.GetEnvironmentVariable("chReadInstructions", sTest, (uint)bufferLength);
+                                PWWrapper.GetEnvironmentVariable("chReadInstructions", sTest, (uint)bufferLength);
 
                                 if (sTest.ToString().ToLower() == "false")
                                 {
-                                    if (PWWrapper.aaApi_PurgeDocumentCopy(iCurrentProject, iDocumentNowe, PWWrapper.aaApi_GetCurrentUserId()))
+                                    if (PWWrapper.aaApi_PurgeDocumentCopy(iCurrentProject, iInstructionsDocNo, PWWrapper.aaApi_GetCurrentUserId()))
                                         MessageBox.Show("Project Instructions will continue to be displayed until you confirm you have read and agreed to them.", "ProjectInstructions status", MessageBoxButtons.OK, MessageBoxIcon.Information);
 
                                 }
                             }
-                            if (iCurrentProject == iRichCount)
+                            if (iCurrentProject == iRichProjectNo)
                             {
                                 PWWrapper.aaApi_DmsDataBufferFree(bufferRichProject);
                                 if (boolDocFound == false)
@@ -447,9 +443,8 @@ namespace PWResourceList
                 //the logic here is different because the document may not be checked in before this hook event
                 if (PWWrapper.aaApi_IsDocumentCopyUpToDate(iProjectNo, iDocumentNo) == false)
                 {
-                    string sPath = null;
                     StringBuilder strPath = new StringBuilder(1024);
-                    bool bCopied = PWWrapper.aaApi_CopyOutDocument(iProjectNo, iDocumentNo, sPath, strPath, strPath.Capacity);
+                    bool bCopied = PWWrapper.aaApi_CopyOutDocument(iProjectNo, iDocumentNo, null, strPath, strPath.Capacity);
 
                     // Set sTest with Environment Variable for VBA/Macro check to exsits
                     bufferLength = 6;
@@ -461,7 +456,7 @@ namespace PWResourceList
                         frmBrowser frmBrowser = new frmBrowser(strPath.ToString());
                         frmBrowser.ShowDialog();
                     }
-                    bufferSize = PWWrapper.GetEnvironmentVariable("chReadInstructions", sTest2, (uint)bufferLength);
+                    PWWrapper.GetEnvironmentVariable("chReadInstructions", sTest2, (uint)bufferLength);
 
                     if (sTest2.ToString().ToLower() == "false")
                     {
@@ -507,7 +502,7 @@ namespace PWResourceList
                 }
 
                 StringBuilder szProjPathSB = new StringBuilder(2048);
-                if (PWWrapper.aaApi_GetProjectNamePath(iProjectNo, false, '\\', szProjPathSB, 2048) == false)
+                if (PWWrapper.aaApi_GetProjectNamePath(iProjectNo, false, '\\', szProjPathSB, szProjPathSB.Capacity) == false)
                 {
                     frmStatusBarCO.Close();
                     MessageBox.Show("ResourceList Error - " + PWWrapper.aaApi_GetLastErrorMessage(),
@@ -540,8 +535,8 @@ namespace PWResourceList
                 {
                     if (PWWrapper.aaApi_DmsDataBufferGetCount(bufferRichProject) == 1)
                     {
-                        int iRichCount = PWWrapper.aaApi_DmsDataBufferGetNumericProperty(bufferRichProject, 1, 0);
-                        PWWrapper.aaApi_GetProjectNamePath(iRichCount, false, '\\', szProjectPath, 2048);
+                        int iRichProjectNo = PWWrapper.aaApi_DmsDataBufferGetNumericProperty(bufferRichProject, 1, 0);
+                        PWWrapper.aaApi_GetProjectNamePath(iRichProjectNo, false, '\\', szProjectPath, szProjectPath.Capacity);
 
                     }
                     PWWrapper.aaApi_DmsDataBufferFree(bufferRichProject);
@@ -598,7 +593,7 @@ namespace PWResourceList
 
                             sFileName = GetXMLValue(attrNodes, "GeneralAttribute", "FileName");
                             frmStatusBarCO.ProgressValue = iOrderNo - 1;
-                            frmStatusBarCO.ProgressLabel = sFileName.ToString() + " (" + iOrderNo.ToString() + "/" + docNodes.Count.ToString() + ")";
+                            frmStatusBarCO.ProgressLabel = sFileName + " (" + iOrderNo.ToString() + "/" + docNodes.Count.ToString() + ")";
                             frmStatusBarCO.Refresh();
                
                             bool bCheckOut = true;
@@ -655,7 +650,7 @@ namespace PWResourceList
                                 szProjPath = PWWrapper.BuildCopyPath(sDataSource, sProjectPath);
                             }
                             StringBuilder szCopiedOutFileSB2 = new StringBuilder(1024);
-                            bool bCopied = true; ;
+                            bool bCopied = true;
 
                             //there is no point copying out the resource if we aren't going to use it
                             //the above hooks handle the execution of the file so do it when we are
@@ -680,7 +675,7 @@ namespace PWResourceList
                                     sMode = sResourceTypeValue;
                                 }
 
-                                if (sMode.ToString() == "")
+                                if (sMode == "")
                                 {
                                     sMode = "Relative";
                                 }
@@ -688,26 +683,26 @@ namespace PWResourceList
                                 XmlElement xmlNode = xmlDoc.CreateElement("Local");
                                 if (sMode == "Absolute")
                                 {
-                                    xmlNode.SetAttribute("Mode", sMode.ToString());
+                                    xmlNode.SetAttribute("Mode", sMode);
                                     xmlNode.SetAttribute("FileDestinationLocation", szEVROVEXProj.ToString() + "\\");
                                 }
                                 else 
                                 {
                                     if(sRichProject == "true")
                                     {
-                                        xmlNode.SetAttribute("Mode", sMode.ToString() + ";proj");
+                                        xmlNode.SetAttribute("Mode", sMode + ";proj");
                                         xmlNode.SetAttribute("FileDestinationLocation", szEVROVEXProj.ToString() + "\\PROJ\\" + sProjectPath.Replace("/", "\\") + "\\");
                                     }
                                     else
                                     {
-                                        xmlNode.SetAttribute("Mode", sMode.ToString());
+                                        xmlNode.SetAttribute("Mode", sMode);
                                         xmlNode.SetAttribute("FileDestinationLocation", szEVROVEXProj.ToString() + "\\" + sProjectPath.Replace("/", "\\") + "\\");
                                     }
                                 }
                                 xmlNode.SetAttribute("FileSourceLocation", szProjPath);
                                 xmlNode.SetAttribute("FileName", Path.GetFileName(szCopiedOutFileSB2.ToString()));
-                                xmlNode.SetAttribute("Order", sOrder.ToString());
-                                xmlNode.SetAttribute("Type", sType.ToString());
+                                xmlNode.SetAttribute("Order", sOrder);
+                                xmlNode.SetAttribute("Type", sType);
                                 docNodes[x].AppendChild(xmlNode);
 
                                 if (sType.ToUpper() == "REGMANXML")
@@ -737,7 +732,7 @@ namespace PWResourceList
                             }
                             else
                             {
-                                if (MessageBox.Show("Failed to Copy Out Resource File " + sFileName.ToString()
+                                if (MessageBox.Show("Failed to Copy Out Resource File " + sFileName
                                                     + ".  If you continue the application may not function properly.  Do you want to continue?",
                                                     "Resource Copy Error", MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.No)
                                 {
@@ -784,26 +779,26 @@ namespace PWResourceList
                             frmStatusBarCO.Refresh();
                             try
                             {
-                                Process RexampleProcess = new Process();
-                                RexampleProcess.StartInfo.FileName = Path.GetFullPath(sExecute);
+                                Process ExecuteProcess = new Process();
+                                ExecuteProcess.StartInfo.FileName = Path.GetFullPath(sExecute);
 
-                                RexampleProcess.StartInfo.UseShellExecute = false;
-                                RexampleProcess.StartInfo.RedirectStandardOutput = true;
+                                ExecuteProcess.StartInfo.UseShellExecute = false;
+                                ExecuteProcess.StartInfo.RedirectStandardOutput = true;
                                 if (sExecute.Contains(".bat"))
                                 {
-                                    RexampleProcess.StartInfo.CreateNoWindow = false;
-                                    RexampleProcess.StartInfo.RedirectStandardError = false;
-                                    RexampleProcess.StartInfo.RedirectStandardInput = false;
-                                    RexampleProcess.StartInfo.RedirectStandardOutput = false;
+                                    ExecuteProcess.StartInfo.CreateNoWindow = false;
+                                    ExecuteProcess.StartInfo.RedirectStandardError = false;
+                                    ExecuteProcess.StartInfo.RedirectStandardInput = false;
+                                    ExecuteProcess.StartInfo.RedirectStandardOutput = false;
 
                                 }
                                 else
-                                    RexampleProcess.StartInfo.CreateNoWindow = true;
+                                    ExecuteProcess.StartInfo.CreateNoWindow = true;
 
-                                RexampleProcess.Start();
-                                if (RexampleProcess.StartInfo.RedirectStandardOutput)
-                                    RexampleProcess.StandardOutput.ReadToEnd();
-                                while (!RexampleProcess.HasExited)
+                                ExecuteProcess.Start();
+                                if (ExecuteProcess.StartInfo.RedirectStandardOutput)
+                                    ExecuteProcess.StandardOutput.ReadToEnd();
+                                while (!ExecuteProcess.HasExited)
                                 {
                                     Thread.Sleep(1000);
                                 }
@@ -842,7 +837,7 @@ namespace PWResourceList
                     if (sTempPath != null)
                     {
                         sTempPath = sTempPath + "bin\\RegManConsole.exe";
-                        FileInfo ProjectWisePath = new FileInfo(sTempPath.ToString());
+                        FileInfo ProjectWisePath = new FileInfo(sTempPath);
                         if (ProjectWisePath.Exists)
                         {
                             sProgPath = sTempPath;
@@ -878,7 +873,7 @@ namespace PWResourceList
                     {
                         frmStatusBarCO.ProgressStatus = "Setting Registry values.";
                         frmStatusBarCO.Refresh();
-                        var sDataSourceArry = sDatasourceName.Split(':');
+                        var sDataSourceArray = sDatasourceName.Split(':');
 
                         // we need to do a little pre process here to check for the debug and testing
                         // environmental variables.  old school projectwise supported this, but apparently
@@ -906,41 +901,41 @@ namespace PWResourceList
                         string sRegManConsoleParameters;
                         if (sProjectName != "")
                         {
-                            sRegManConsoleParameters = "/debug=" + sDebug.ToString()
-                                    + "/testing=" + sTest.ToString()
+                            sRegManConsoleParameters = "/debug=" + sDebug
+                                    + "/testing=" + sTest
                                     + "/mode=PW/file=" + szCopiedOutFileSB.ToString()
                                     + "/projno=" + sProjectNo + "/"
                                     + "DSQUALNAME=" + sDatasourceName + "/"
                                     + "projname=" + sProjectName + "/"
-                                    + "DSNAME=" + sDataSourceArry[1] + "/"
+                                    + "DSNAME=" + sDataSourceArray[1] + "/"
                                     + "PWWORKDIR=" + PWWrapper.aaApi_GetWorkingDirectory().ToString();
                         }
                         else
                         {
-                               sRegManConsoleParameters = "/debug=" + sDebug.ToString()
-                                            + "/testing=" + sTest.ToString()
+                               sRegManConsoleParameters = "/debug=" + sDebug
+                                            + "/testing=" + sTest
                                             + "/mode=PW/file=" + szCopiedOutFileSB.ToString()
                                             + "/projno=" + sProjectNo + "/"
                                             + "DSQUALNAME=" + sDatasourceName + "/"
-                                            + "DSNAME=" + sDataSourceArry[1] + "/"
+                                            + "DSNAME=" + sDataSourceArray[1] + "/"
                                             + "PWWORKDIR=" + PWWrapper.aaApi_GetWorkingDirectory().ToString();
                         }
 
-                        Process RexampleProcess = new Process();
+                        Process RegManProcess = new Process();
 
-                        RexampleProcess.StartInfo.FileName = Path.GetFullPath(sProgPath);
+                        RegManProcess.StartInfo.FileName = Path.GetFullPath(sProgPath);
                         // Mono splits the arguments as a shell does, where "\" escapes the next character
-                        RexampleProcess.StartInfo.Arguments = Path.DirectorySeparatorChar == '/' ? sRegManConsoleParameters.Replace("\\", "\\\\") : sRegManConsoleParameters;
+                        RegManProcess.StartInfo.Arguments = Path.DirectorySeparatorChar == '/' ? sRegManConsoleParameters.Replace("\\", "\\\\") : sRegManConsoleParameters;
 
-                        RexampleProcess.StartInfo.UseShellExecute = false;
-                        RexampleProcess.StartInfo.RedirectStandardOutput = true;
-                        RexampleProcess.StartInfo.CreateNoWindow = true;
+                        RegManProcess.StartInfo.UseShellExecute = false;
+                        RegManProcess.StartInfo.RedirectStandardOutput = true;
+                        RegManProcess.StartInfo.CreateNoWindow = true;
 
-                        RexampleProcess.Start();
-                        string sOutput = RexampleProcess.StandardOutput.ReadToEnd();
+                        RegManProcess.Start();
+                        RegManProcess.StandardOutput.ReadToEnd();
 
                         // Wait to finish
-                        RexampleProcess.WaitForExit();
+                        RegManProcess.WaitForExit();
                     }
                 }
 
@@ -1010,7 +1005,7 @@ namespace PWResourceList
                 {
 
                     StringBuilder szCurrentProjectPath = new StringBuilder(2048);
-                    if (PWWrapper.aaApi_GetProjectNamePath(Convert.ToInt32(iProjectNo), false, '\\', szCurrentProjectPath, 2048) == false)
+                    if (PWWrapper.aaApi_GetProjectNamePath(iProjectNo, false, '\\', szCurrentProjectPath, szCurrentProjectPath.Capacity) == false)
                     {
                         return false;
                     }
@@ -1021,8 +1016,8 @@ namespace PWResourceList
                     string sbasename = Path.GetFileNameWithoutExtension(sDocumentName);
 
                     string sql = string.Format("SELECT o_projectno,o_itemno,o_setno FROM dms_doc where o_settype = 2  and o_itemname  = '{0}'", sbasename.Replace("'", "''"));
-                    int pVoid = 0;
-                    int iRows = PWWrapper.aaApi_SqlSelect(sql, IntPtr.Zero, ref pVoid);
+                    int iColumnCount = 0;
+                    int iRows = PWWrapper.aaApi_SqlSelect(sql, IntPtr.Zero, ref iColumnCount);
 
                     for (int i = 0; i < iRows; i++)
                     {
@@ -1032,7 +1027,7 @@ namespace PWResourceList
 
 
                         StringBuilder szParentProjectPath = new StringBuilder(2048);
-                        if (PWWrapper.aaApi_GetProjectNamePath(Convert.ToInt32(projectno), false, '\\', szParentProjectPath, 2048) == false)
+                        if (PWWrapper.aaApi_GetProjectNamePath(Convert.ToInt32(projectno), false, '\\', szParentProjectPath, szParentProjectPath.Capacity) == false)
                         {
                             continue;
                         }
@@ -1086,7 +1081,7 @@ namespace PWResourceList
                                             sMode = sResourceTypeValue;
                                         }
 
-                                        if (sMode.ToString() == "")
+                                        if (sMode == "")
                                         {
                                             sMode = "Relative";
                                         }
@@ -1096,12 +1091,12 @@ namespace PWResourceList
 
                                         if (sMode == "Absolute")
                                         {
-                                            xmlFileLevelNode.SetAttribute("Mode", sMode.ToString());
+                                            xmlFileLevelNode.SetAttribute("Mode", sMode);
                                             xmlFileLevelNode.SetAttribute("FileDestinationLocation", szEVROVEXProj.ToString() + "\\");
                                         }
                                         else
                                         {
-                                            xmlFileLevelNode.SetAttribute("Mode", sMode.ToString() + ";proj");
+                                            xmlFileLevelNode.SetAttribute("Mode", sMode + ";proj");
                                             xmlFileLevelNode.SetAttribute("FileDestinationLocation", szEVROVEXProj.ToString() + "\\PROJ\\" + szParentProjectPath.Replace("/", "\\") + "\\");
                                         }
                                         xmlFileLevelNode.SetAttribute("FileSourceLocation", szProjPath);
@@ -1118,7 +1113,7 @@ namespace PWResourceList
                                     {
                                         MessageBox.Show(PWWrapper.aaApi_GetLastErrorMessage(),
                                                    "Failed to checkout File", MessageBoxButtons.YesNo, MessageBoxIcon.Question);
-                                        if (MessageBox.Show("Failed to Copy Out Set File " + sActualName.ToString()
+                                        if (MessageBox.Show("Failed to Copy Out Set File " + sActualName
                                                     + ".  If you continue the application may not function properly.  Do you want to continue?",
                                                     "Resource Copy Error", MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.No)
                                         {
@@ -1137,7 +1132,6 @@ namespace PWResourceList
 
                             string szProjPath2 = PWWrapper.BuildCopyPath(sDatasourceName, szParentProjectPath.ToString());
                             StringBuilder szCopiedOutFileSB2 = new StringBuilder(1024);
-                            bCopyOut = true;
                             bCopyOut = PWWrapper.aaApi_GiveOutDocument(Convert.ToInt32(projectno), Convert.ToInt32(szCopiedOutSetFileID), szProjPath2, szCopiedOutFileSB2, szCopiedOutFileSB2.Capacity);
 
                             if (bCopyOut)
@@ -1195,7 +1189,7 @@ namespace PWResourceList
         {
             bool bCopyOut = false;
             string projectno = "";
-            string szCopiedOutSetFileID = "";
+            string szParentProjectSetFile = "";
 
             try
             {
@@ -1203,7 +1197,7 @@ namespace PWResourceList
                 {
 
                     StringBuilder szCurrentProjectPath = new StringBuilder(2048);
-                    if (PWWrapper.aaApi_GetProjectNamePath(Convert.ToInt32(iProjectNo), false, '\\', szCurrentProjectPath, 2048) == false)
+                    if (PWWrapper.aaApi_GetProjectNamePath(iProjectNo, false, '\\', szCurrentProjectPath, szCurrentProjectPath.Capacity) == false)
                     {
                         return false;
                     }
@@ -1214,17 +1208,17 @@ namespace PWResourceList
                     string sbasename = Path.GetFileNameWithoutExtension(sDocumentName);
 
                     string sql = string.Format("SELECT o_projectno,o_itemno,o_setno FROM dms_doc where o_settype = 2 and o_projectno = {0} and o_itemname  = '{1}_C3DDS'", iProjectNo, sbasename.Replace("'", "''"));
-                    int pVoid = 0;
-                    int iRows = PWWrapper.aaApi_SqlSelect(sql, IntPtr.Zero, ref pVoid);
+                    int iColumnCount = 0;
+                    int iRows = PWWrapper.aaApi_SqlSelect(sql, IntPtr.Zero, ref iColumnCount);
 
                     for (int i = 0; i < iRows; i++)
                     {
                         projectno = PWWrapper.aaApi_SqlSelectGetData(i, 0);
                         PWWrapper.aaApi_SqlSelectGetData(i, 1);
-                        szCopiedOutSetFileID = PWWrapper.aaApi_SqlSelectGetData(i, 2);
+                        szParentProjectSetFile = PWWrapper.aaApi_SqlSelectGetData(i, 2);
 
                         StringBuilder szParentProjectPath = new StringBuilder(2048);
-                        if (PWWrapper.aaApi_GetProjectNamePath(Convert.ToInt32(projectno), false, '\\', szParentProjectPath, 2048) == false)
+                        if (PWWrapper.aaApi_GetProjectNamePath(Convert.ToInt32(projectno), false, '\\', szParentProjectPath, szParentProjectPath.Capacity) == false)
                         {
                             continue;
                         }
@@ -1233,7 +1227,7 @@ namespace PWResourceList
                         string szProjPath="";
                         if (parentfolders[0] == structfolder[0])
                         {
-                            IntPtr bufferSetData = PWWrapper.aaApi_SelectSetDataBuffer(Convert.ToInt32(szCopiedOutSetFileID));
+                            IntPtr bufferSetData = PWWrapper.aaApi_SelectSetDataBuffer(Convert.ToInt32(szParentProjectSetFile));
                             if (bufferSetData != IntPtr.Zero)
                             {
                                 for (int j = 0; j < PWWrapper.aaApi_DmsDataBufferGetCount(bufferSetData); j++)
@@ -1263,7 +1257,7 @@ namespace PWResourceList
                                     {
                                         MessageBox.Show(PWWrapper.aaApi_GetLastErrorMessage(),
                                                   "Failed to copy out File", MessageBoxButtons.YesNo, MessageBoxIcon.Question);
-                                        if (MessageBox.Show("Failed to Copy Out Set File " + sActualName.ToString()
+                                        if (MessageBox.Show("Failed to Copy Out Set File " + sActualName
                                                     + ".  If you continue the application may not function properly.  Do you want to continue?",
                                                     "Resource Copy Error", MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.No)
                                         {
@@ -1297,7 +1291,7 @@ namespace PWResourceList
                 }
 
                 StringBuilder szProjPathSB = new StringBuilder(2048);
-                if (PWWrapper.aaApi_GetProjectNamePath(iProjectNo, false, '\\', szProjPathSB, 2048) == false)
+                if (PWWrapper.aaApi_GetProjectNamePath(iProjectNo, false, '\\', szProjPathSB, szProjPathSB.Capacity) == false)
                 {
                     MessageBox.Show("ResourceList Error - " + PWWrapper.aaApi_GetLastErrorMessage(),
                                     "ResourceList Purge Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
@@ -1321,8 +1315,7 @@ namespace PWResourceList
                 int bufferLength = 5;
                 StringBuilder szEVROVEXProj = new StringBuilder(bufferLength);
 
-                uint bufferSize;
-                bufferSize = PWWrapper.GetEnvironmentVariable("SystemDrive", szEVROVEXProj, (uint)bufferLength);
+                PWWrapper.GetEnvironmentVariable("SystemDrive", szEVROVEXProj, (uint)bufferLength);
 
                 //we don't need to copyout the resources at this moment, we will just retrieve the file names in memory
 
@@ -1412,9 +1405,9 @@ namespace PWResourceList
             try
             {
                 int bufferLength = 1024;
-                StringBuilder emvBuilder = new StringBuilder(bufferLength);
+                StringBuilder envBuilder = new StringBuilder(bufferLength);
                 uint bufferSize;
-                bufferSize = PWWrapper.GetEnvironmentVariable("chResourceList", emvBuilder, (uint)bufferLength);
+                bufferSize = PWWrapper.GetEnvironmentVariable("chResourceList", envBuilder, (uint)bufferLength);
                 if (bufferSize <= 0)
                 {
                     MessageBox.Show("The ResourecList Editor does not have the file open.",
@@ -1426,7 +1419,7 @@ namespace PWResourceList
                 XmlDocument singleRowDoc = new XmlDocument();
 
 
-                xmlDoc.Load(emvBuilder.ToString());
+                xmlDoc.Load(envBuilder.ToString());
 
                 System.Xml.XmlNodeList docNodes = xmlDoc.GetElementsByTagName("Document");
 
@@ -1450,7 +1443,7 @@ namespace PWResourceList
                 singleRowDoc.DocumentElement.SetAttribute("RichProject", isRichProject);
 
                 StringBuilder szProjPath = new StringBuilder(2048);
-                if (PWWrapper.aaApi_GetProjectNamePath(iProjectNo, false, '\\', szProjPath, 2048) == true)
+                if (PWWrapper.aaApi_GetProjectNamePath(iProjectNo, false, '\\', szProjPath, szProjPath.Capacity) == true)
                 {
 
                     singleRowDoc.DocumentElement.SetAttribute("ProjectPath", szProjPath.ToString());
@@ -1466,7 +1459,7 @@ namespace PWResourceList
                     sMode = sResourceTypeValue;
                 }
 
-                if (sMode.ToString() == "")
+                if (sMode == "")
                 {
                     sMode = "Relative";
                 }
@@ -1481,9 +1474,9 @@ namespace PWResourceList
 
                     string szFileName = PWWrapper.aaApi_GetDocumentStringProperty(PWWrapper.DocumentProperty.FileName, 0);
 
-                    string szFileExtenstion = Path.GetExtension(szFileName);
+                    string szFileExtension = Path.GetExtension(szFileName);
 
-                    if (szFileExtenstion.ToUpper() == ".CAB")
+                    if (szFileExtension.ToUpper() == ".CAB")
                     {
                         singleRowDoc.DocumentElement.SetAttribute("Type", "CAB");
                     }
@@ -1492,9 +1485,9 @@ namespace PWResourceList
                         singleRowDoc.DocumentElement.SetAttribute("Type", "Other");
                     }
 
-                    if (szFileExtenstion.ToUpper() == ".XML")
+                    if (szFileExtension.ToUpper() == ".XML")
                     {
-                        if (MessageBox.Show("Is " + szFileName.ToString() + " a Regman type XML file?",
+                        if (MessageBox.Show("Is " + szFileName + " a Regman type XML file?",
                                      "ResourceList Editor", MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes)
                         {
                             singleRowDoc.DocumentElement.SetAttribute("Type", "RegmanXML");
@@ -1518,7 +1511,7 @@ namespace PWResourceList
                     XmlNode thisNode = xmlDoc.ImportNode(singleRowDoc.DocumentElement, true);
 
                     xmlDoc.DocumentElement.AppendChild(thisNode);
-                    xmlDoc.Save(emvBuilder.ToString());
+                    xmlDoc.Save(envBuilder.ToString());
                 }
 
                 return true;
